@@ -1,0 +1,8 @@
+namespace Pellelix.QIK.CLI.Runtime
+{
+    public enum InputParameterUsage
+    {        
+        CommandArgument,        
+        EnvironmentVariable,        
+    }
+}
