@@ -1,0 +1,15 @@
+#!/usr/bin/env bash
+# Builds the whole suite, starts the stand-ins the tests use, runs every test project under Mono
+# and prints one closing line "N passed, N failed".
+set -uo pipefail
+cd "$(dirname "$0")"
+export MONO_IOMAP=all DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
+dotnet build PellelixSuite.slnx -v q -nologo || { echo "0 passed, 1 failed"; exit 1; }
+log=$(mktemp)
+dotnet test PellelixSuite.slnx --no-build -nologo 2>&1 | tee "$log"
+status=${PIPESTATUS[0]}
+passed=$(grep -oE "Passed: +[0-9]+" "$log" | awk '{s+=$2} END {print s+0}')
+failed=$(grep -oE "Failed: +[0-9]+" "$log" | awk '{s+=$2} END {print s+0}')
+[ "$status" -ne 0 ] && [ "$failed" -eq 0 ] && failed=1
+echo "$passed passed, $failed failed"
+exit "$status"
