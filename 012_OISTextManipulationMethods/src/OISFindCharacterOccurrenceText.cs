@@ -99,9 +99,9 @@ public class OISFindCharacterOccurrenceText
 		patternposition9 = patternposition8 + resultsfor8.IndexOf(character) + charPosition;
 		patternposition10 = patternposition9 + resultsfor9.IndexOf(character) + charPosition;
 
-			// A depth outside 1 to 10 matches no case, which leaves Results empty and the position
-			// at 1.
-			switch (depth)
+			// A depth outside 1 to 10, or past the number of occurrences, matches no case, which
+			// leaves Results empty and the position at 1.
+			switch (texttoparse.Split(new string[] { character }, StringSplitOptions.None).Length - 1 < depth ? 0 : depth)
 			{
 
 				case 1:

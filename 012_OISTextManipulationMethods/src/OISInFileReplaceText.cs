@@ -71,7 +71,7 @@ public class OISInFileReplaceText
 		{
 			while ((lineText = tempFileSR.ReadLine()) != null )
 			{
-			string findtextRegEx = Regex.Unescape(findtext);
+			string findtextRegEx = findtext;
 			string replacetextRegEx = Regex.Unescape(replacetext);
 
 				// Each line is matched on its own without its line break, so a pattern cannot span

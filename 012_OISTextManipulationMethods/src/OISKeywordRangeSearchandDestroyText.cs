@@ -118,8 +118,8 @@ public class OISKeywordRangeSearchandDestroyText
 						{
 							lineCountOld = lineCountOld = lineCountOld + 1;
 							// Keeps only the lines ahead of the match, e.g. a match on line 3
-							// keeps lines 1 and 2.
-							if (lineCountOld < lineNum)
+							// keeps lines 1 and 2; with no match every line is kept.
+							if (lineCountOld < lineNum || !foundText)
 							{
 								tempFileSW.WriteLine(lineText);
 							}

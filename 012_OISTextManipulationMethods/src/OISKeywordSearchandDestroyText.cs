@@ -78,14 +78,10 @@ public class OISKeywordSearchandDestroyText
 	[PellelixMethod]
 	public void keywordSearchandDestroy() {
 
-			// The count covers non-empty search texts, and the switch tests texts 1 up to that
-			// count. Fill the texts from 1 upward: with only texts 1 and 3 set, the count is 2,
-			// and the empty text 2 makes IndexOf return 0 on every line, so every line is deleted.
-			if (searchtext1.Length > 0) {searchTextCounter = searchTextCounter = searchTextCounter + 1;}
-			if (searchtext2.Length > 0) {searchTextCounter = searchTextCounter = searchTextCounter + 1;}
-			if (searchtext3.Length > 0) {searchTextCounter = searchTextCounter = searchTextCounter + 1;}
-			if (searchtext4.Length > 0) {searchTextCounter = searchTextCounter = searchTextCounter + 1;}
-			if (searchtext5.Length > 0) {searchTextCounter = searchTextCounter = searchTextCounter + 1;}
+			// The count covers non-empty search texts, and the switch tests the filled texts in
+			// order, so a gap between filled texts is skipped.
+			string[] keys = Array.FindAll(new string[] { searchtext1, searchtext2, searchtext3, searchtext4, searchtext5 }, t => t.Length > 0);
+			searchTextCounter = keys.Length;
 
 		textfilenamepath = ksadFileInfo.FullName;
 		temptextfilenamepath = textfilenamepath + ".tmp";
@@ -106,7 +102,7 @@ public class OISKeywordSearchandDestroyText
 				switch (searchTextCounter)
 				{
 				case 1:
-					if (lineText.IndexOf(searchtext1) < 0)
+					if (lineText.IndexOf(keys[0]) < 0)
 					{
 					tempFileSW.WriteLine(lineText);
 					}
@@ -114,25 +110,25 @@ public class OISKeywordSearchandDestroyText
 				case 2:
 					// The non-short-circuit & evaluates every IndexOf; a line is kept only when
 					// none of the texts occurs in it.
-					if ((lineText.IndexOf(searchtext1) < 0) & (lineText.IndexOf(searchtext2) < 0))
+					if ((lineText.IndexOf(keys[0]) < 0) & (lineText.IndexOf(keys[1]) < 0))
 					{
 					tempFileSW.WriteLine(lineText);
 					}
 				break;
 				case 3:
-					if ((lineText.IndexOf(searchtext1) < 0) & (lineText.IndexOf(searchtext2) < 0) & (lineText.IndexOf(searchtext3) < 0))
+					if ((lineText.IndexOf(keys[0]) < 0) & (lineText.IndexOf(keys[1]) < 0) & (lineText.IndexOf(keys[2]) < 0))
 					{
 					tempFileSW.WriteLine(lineText);
 					}
 				break;
 				case 4:
-					if ((lineText.IndexOf(searchtext1) < 0) & (lineText.IndexOf(searchtext2) < 0) & (lineText.IndexOf(searchtext3) < 0) & (lineText.IndexOf(searchtext4) < 0))
+					if ((lineText.IndexOf(keys[0]) < 0) & (lineText.IndexOf(keys[1]) < 0) & (lineText.IndexOf(keys[2]) < 0) & (lineText.IndexOf(keys[3]) < 0))
 					{
 					tempFileSW.WriteLine(lineText);
 					}
 				break;
 				case 5:
-					if ((lineText.IndexOf(searchtext1) < 0) & (lineText.IndexOf(searchtext2) < 0) & (lineText.IndexOf(searchtext3) < 0) & (lineText.IndexOf(searchtext4) < 0) & (lineText.IndexOf(searchtext5) < 0))
+					if ((lineText.IndexOf(keys[0]) < 0) & (lineText.IndexOf(keys[1]) < 0) & (lineText.IndexOf(keys[2]) < 0) & (lineText.IndexOf(keys[3]) < 0) & (lineText.IndexOf(keys[4]) < 0))
 					{
 					tempFileSW.WriteLine(lineText);
 					}

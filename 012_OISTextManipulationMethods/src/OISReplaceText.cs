@@ -48,9 +48,9 @@ public class OISReplaceText
 
 		if (isregex)
 		{
-		// Unescape turns sequences such as \n or \t typed into either input into the real
-		// characters before the regex uses them.
-		string findtextRegEx = Regex.Unescape(findtext);
+		// The pattern goes to the regex as typed, which reads \n, \t and \d itself; Unescape turns
+		// \n or \t typed into the replacement into the real characters.
+		string findtextRegEx = findtext;
 		string replacetextRegEx = Regex.Unescape(replacetext);
 
 			// Multiline lets ^ and $ match at each line break in the input, not only at the start
