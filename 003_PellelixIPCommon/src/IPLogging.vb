@@ -191,6 +191,10 @@ Public Class IPLogging
         Information
         Warning
         [Error]
+        NoLogging
+        Debug = Information
+        Warnings = Warning
+        Errors = [Error] : ExecutionFailure = [Error] : LogLevelError = [Error] : LogError = [Error] : Exception = [Error]
     End Enum
 
 #End Region
@@ -265,3 +269,10 @@ Public Class IPLogging
 #End Region
 
 End Class
+
+''' <summary>
+''' The log prefix of the SharePoint activities, as Common.IPLOGGING_APP_NAME.
+''' </summary>
+Public Module IPLoggingApp
+    Public Const IPLOGGING_APP_NAME As String = "IP_SharePoint"
+End Module
