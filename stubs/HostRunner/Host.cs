@@ -257,7 +257,8 @@ namespace HostRunner
                 {
                     string value;
                     if (values.TryGetValue(input.Name, out value)) values.Remove(input.Name);
-                    else if (input.Default != null) value = System.Convert.ToString(input.Default);
+                    // As in the host, an optional input is only sent when the user adds it, so its default does not fill it.
+                    else if (input.Default != null && input.Required) value = System.Convert.ToString(input.Default);
                     else if (input.Required) throw new HostException("The input \"" + input.Name + "\" is required.");
                     else continue;
                     inputs.Add(input.Name, new Value(value));
