@@ -200,6 +200,7 @@ namespace HostRunner
         public IPellelixInput WithFolderBrowser() { return this; }
         IPellelixInput IPellelixInput.WithListBrowser(params object[] values) { return this; }
         IPellelixInput IPellelixInput.WithListBrowser(IEnumerable values) { return this; }
+        public IPellelixInput WithEnumBrowser(Type enumType) { return this; }
         public IPellelixOutput AsString() { return this; }
         public IPellelixOutput AsNumber() { return this; }
         public IPellelixOutput AsDateTime() { return this; }

@@ -36,6 +36,7 @@ namespace Pellelix.QuickIntegrationKit
         IPellelixInput WithFolderBrowser();
         IPellelixInput WithListBrowser(params object[] values);
         IPellelixInput WithListBrowser(IEnumerable values);
+        IPellelixInput WithEnumBrowser(Type enumType);
     }
 
     public interface IPellelixOutput
