@@ -66,7 +66,7 @@ Public Class Form1
             MsgBox("There is no policy template file in the folder, please use" & _
                 " the Pellelix UI Generator to create such a file and restart this" & _
                 " application")
-            Me.Close()
+            AddHandler Me.Load, Sub() Me.Close()
         End If
     End Sub
 
