@@ -463,11 +463,11 @@ namespace RecycleBinPellelix
                 count = 0;
                 LogMessageToFile("StoredProc used: " + StoredProc);
                 string[] keywords = lbDeletedPolicies.SelectedItem.ToString().Split('|');
-                // The third '|'-separated field of the list entry is the policy id; entries are
-                // built as "date | name | id", so the split leaves a leading space, which the Guid
-                // parser tolerates. The placeholder entry "No policy is flagged as deleted" has no
-                // third field and throws here, ending in the generic catch below.
-                Guid tmpGUID = new Guid(keywords[2].ToString());
+                // The last '|'-separated field of the list entry is the policy id (a name may hold
+                // '|'); entries are built as "date | name | id", so the split leaves a leading space,
+                // which the Guid parser tolerates. The placeholder entry "No policy is flagged as
+                // deleted" holds no id and throws here, ending in the generic catch below.
+                Guid tmpGUID = new Guid(keywords[keywords.Length - 1].ToString());
                 LogMessageToFile("StoredProc paramater (Policy): " + lbDeletedPolicies.SelectedItem.ToString());
                 cmd.CommandText = (StoredProc);
                 cmd.CommandType = System.Data.CommandType.StoredProcedure;
