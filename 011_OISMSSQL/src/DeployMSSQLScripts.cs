@@ -126,13 +126,13 @@ namespace OISMSSQL
                 }
             }
 
-            // Runs slots 1..validScriptCount in order. If a middle slot is empty, that empty slot
-            // is opened and a later filled slot is skipped. Scripts run one after another on
+            // Runs the filled slots in order, skipping empty ones. Scripts run one after another on
             // separate connections, so an earlier script's changes persist when a later one fails.
-            for (int i = 1; i <= validScriptCount; i++)
+            for (int i = 1; i <= scriptCount; i++)
             {
                 scriptno = i.ToString().PadLeft(padValue, '0');
                 baleet = "SQL Script " + scriptno;
+                if (request.Inputs[baleet].AsString().Length == 0) continue;
                 // An empty or invalid path makes FileInfo throw ArgumentException.
                 System.IO.FileInfo sqlScriptFile = new System.IO.FileInfo(request.Inputs[baleet].AsString());
                 sqlScriptName = sqlScriptFile.Name;

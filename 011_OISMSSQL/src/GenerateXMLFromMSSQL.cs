@@ -156,12 +156,11 @@ namespace OISMSSQL
                 }
             }
 
-            // Runs slots 1..validQueryCount in order, not the slots that were actually counted.
-            // Filled slots 1, 2 and 4 give a count of 3, so slots 1, 2 and 3 run and slot 4 is
-            // never read.
-            for (int j = 1; j <= validQueryCount; j++)
+            // Runs the slots that were counted, in order: filled slots 1, 2 and 4 run 1, 2 and 4.
+            for (int j = 1; j <= queryCount; j++)
             {
                 zero = j.ToString().PadLeft(padValue, '0');
+                if ((request.Inputs[zero + " SQL Query"].AsString().Length == 0) || (request.Inputs[zero + " SQL Dataset Name"].AsString().Length == 0)) continue;
                 string xmlOutputPath;
                 if (xmlFileOutput == true)
                 {

@@ -203,8 +203,8 @@ namespace StandardOISLogging
 						// Write Log Data to File:
 						wf.writeToFile(outputFile, completeData);
 
-						// Publish Standard OIS Log File Path:
-						outputItems.Add("Standard OIS Logging Output File Path", completeLogFilePath);
+						// Publish Standard OIS Log File Path (the last row's):
+						outputItems["Standard OIS Logging Output File Path"] = completeLogFilePath;
 					}
 				}
 				

@@ -193,9 +193,8 @@ namespace StandardOISLogging
 
                         wf.writeToFile(standardOISLogFile, sqlResultsSplit);
 
-                        // Add throws on a repeated key, so more than one result row makes this
-                        // step fail.
-                        resultsOIS.Add("Standard OIS Logging Output File Path", logFilePath);
+                        // With more than one result row, the last row's path is published.
+                        resultsOIS["Standard OIS Logging Output File Path"] = logFilePath;
                     }
                 }
 

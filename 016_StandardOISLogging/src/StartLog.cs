@@ -197,9 +197,10 @@ namespace StandardOISLogging
                         // The row is written as returned, with no retrieval prefix.
                         wf.writeToFile(fileToWrite, oisLog);
 
-                        // The published value is the full file path, file name included.
-                        outputOIS.Add("Standard OIS Logging Output File Path",
-                            fullPath);
+                        // The published value is the full file path, file name included (the last
+                        // row's).
+                        outputOIS["Standard OIS Logging Output File Path"] =
+                            fullPath;
                     }
                 }
 

@@ -203,8 +203,8 @@ namespace StandardOISLogging
 
                         // Publishes the full file path including the file name, whereas GetLogData
                         // publishes only the directory.
-                        outputOIS.Add("Standard OIS Logging Output File Path",
-                            fullPath);
+                        outputOIS["Standard OIS Logging Output File Path"] =
+                            fullPath;
                     }
                 }
 

@@ -234,7 +234,7 @@ namespace SqlServer
             }
             catch (MySqlException e)
             {
-                if (e.Number == 1049) t.Error(4060, 11, "Cannot open database \"" + database + "\" requested by the login. The login failed.");
+                if (e.Number == 1049 || e.Number == 1044) t.Error(4060, 11, "Cannot open database \"" + database + "\" requested by the login. The login failed.");
                 else t.Error(18456, 14, "Login failed for user '" + builder.UserID + "'.");
                 t.Done(0xFD, 2, 0, 0);
                 Send(t.Bytes);
