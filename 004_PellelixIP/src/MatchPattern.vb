@@ -200,10 +200,8 @@ Public Class MatchPattern
 
     Private Function GetMatchNumberToReturn() As Integer
         log.StartMethod("GetMatchNumberToReturn")
-        ' This reads the raw request value again, not the manipulated property that
-        ' ValidateReturnMatchNumber checked. The two agree only when manipulation leaves the value
-        ' unchanged.
-        Dim intMatchNumber As Integer = _request.Inputs.Item("Return Match Number").AsInt32()
+        ' This reads the manipulated property that ValidateReturnMatchNumber checked.
+        Dim intMatchNumber As Integer = CInt(_properties.Item("Return Match Number"))
         log.WriteLog("Result = " & intMatchNumber)
         log.EndMethod()
         Return intMatchNumber

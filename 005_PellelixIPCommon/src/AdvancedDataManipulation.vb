@@ -731,11 +731,11 @@ Public Class AdvancedDataManipulation
         log.StartMethod("ProcessFunctionIf")
 
         Dim result As String = String.Empty
-        Dim input1 As Object = functionData.Item(1)
-        Dim input2 As Object = functionData.Item(2)
         ' The default is a case-sensitive string comparison, and an explicit "string" keeps it.
         Dim compareType As AdvancedDataManipulation.CompareTypeEnum = CompareTypeEnum.StringCaseSensitive
         If ValidateFunctionIfArguments(functionData) Then
+            Dim input1 As Object = functionData.Item(1)
+            Dim input2 As Object = functionData.Item(2)
 
             If functionData.Count = 6 Then
                 If functionData.Item(5).ToString().ToLower() = "number" Then
@@ -1633,11 +1633,9 @@ Public Class AdvancedDataManipulation
             Throw (New System.Exception("Invalid number of arguments for ""Field"" function.  Original Input String = " & _originalInput))
         End If
 
-        If Not IsNumeric(functionData.Item(2)) Then
-            If Not functionData.Item(2) > 0 Then
-                log.WriteLog("Argument 3 is invalid (value = " & functionData.Item(2).ToString() & ").  Original Input String = " & _originalInput, IPLogging.LogLevelEnum.Warning)
-                Throw (New System.Exception("Argument 3 is invalid (value = " & functionData.Item(2).ToString() & ").  Original Input String = " & _originalInput))
-            End If
+        If Not IsNumeric(functionData.Item(2)) OrElse Not functionData.Item(2) > 0 Then
+            log.WriteLog("Argument 3 is invalid (value = " & functionData.Item(2).ToString() & ").  Original Input String = " & _originalInput, IPLogging.LogLevelEnum.Warning)
+            Throw (New System.Exception("Argument 3 is invalid (value = " & functionData.Item(2).ToString() & ").  Original Input String = " & _originalInput))
         End If
 
         If functionData.Count = 4 Then
@@ -1666,11 +1664,9 @@ Public Class AdvancedDataManipulation
             Throw (New System.Exception("Invalid number of arguments for ""FindPattern"" function.  Original Input String = " & _originalInput))
         End If
 
-        If Not IsNumeric(functionData.Item(2)) Then
-            If Not functionData.Item(2) > 0 Then
-                log.WriteLog("Argument 3 is invalid (value = " & functionData.Item(2).ToString() & ").  Original Input String = " & _originalInput, IPLogging.LogLevelEnum.Warning)
-                Throw (New System.Exception("Argument 3 is invalid (value = " & functionData.Item(2).ToString() & ").  Original Input String = " & _originalInput))
-            End If
+        If Not IsNumeric(functionData.Item(2)) OrElse Not functionData.Item(2) > 0 Then
+            log.WriteLog("Argument 3 is invalid (value = " & functionData.Item(2).ToString() & ").  Original Input String = " & _originalInput, IPLogging.LogLevelEnum.Warning)
+            Throw (New System.Exception("Argument 3 is invalid (value = " & functionData.Item(2).ToString() & ").  Original Input String = " & _originalInput))
         End If
 
         isValid = True
@@ -1766,11 +1762,9 @@ Public Class AdvancedDataManipulation
             Throw (New System.Exception("Invalid number of arguments for ""Left"" function.  Original Input String = " & _originalInput))
         End If
 
-        If Not IsNumeric(functionData.Item(1)) Then
-            If Not functionData.Item(1) > 0 Then
-                log.WriteLog("Argument 2 is invalid (value = " & functionData.Item(1).ToString() & ").  Original Input String = " & _originalInput, IPLogging.LogLevelEnum.Warning)
-                Throw (New System.Exception("Argument 2 is invalid (value = " & functionData.Item(1).ToString() & ").  Original Input String = " & _originalInput))
-            End If
+        If Not IsNumeric(functionData.Item(1)) OrElse Not functionData.Item(1) > 0 Then
+            log.WriteLog("Argument 2 is invalid (value = " & functionData.Item(1).ToString() & ").  Original Input String = " & _originalInput, IPLogging.LogLevelEnum.Warning)
+            Throw (New System.Exception("Argument 2 is invalid (value = " & functionData.Item(1).ToString() & ").  Original Input String = " & _originalInput))
         End If
 
         isValid = True
@@ -1841,11 +1835,9 @@ Public Class AdvancedDataManipulation
         End If
 
         For i = 1 To 2 Step 1
-            If Not IsNumeric(functionData.Item(i)) Then
-                If Not functionData.Item(i) > 0 Then
-                    log.WriteLog("Argument " & (i + 1).ToString() & " is invalid (value = " & functionData.Item(i).ToString() & ").  Original Input String = " & _originalInput, IPLogging.LogLevelEnum.Warning)
-                    Throw (New System.Exception("Argument " & (i + 1).ToString() & " is invalid (value = " & functionData.Item(i).ToString() & ").  Original Input String = " & _originalInput))
-                End If
+            If Not IsNumeric(functionData.Item(i)) OrElse Not functionData.Item(i) > 0 Then
+                log.WriteLog("Argument " & (i + 1).ToString() & " is invalid (value = " & functionData.Item(i).ToString() & ").  Original Input String = " & _originalInput, IPLogging.LogLevelEnum.Warning)
+                Throw (New System.Exception("Argument " & (i + 1).ToString() & " is invalid (value = " & functionData.Item(i).ToString() & ").  Original Input String = " & _originalInput))
             End If
         Next
 
@@ -1977,11 +1969,9 @@ Public Class AdvancedDataManipulation
             Throw (New System.Exception("Invalid number of arguments for ""Right"" function.  Original Input String = " & _originalInput))
         End If
 
-        If Not IsNumeric(functionData.Item(1)) Then
-            If Not functionData.Item(1) > 0 Then
-                log.WriteLog("Argument 2 is invalid (value = " & functionData.Item(1).ToString() & ").  Original Input String = " & _originalInput, IPLogging.LogLevelEnum.Warning)
-                Throw (New System.Exception("Argument 2 is invalid (value = " & functionData.Item(1).ToString() & ").  Original Input String = " & _originalInput))
-            End If
+        If Not IsNumeric(functionData.Item(1)) OrElse Not functionData.Item(1) > 0 Then
+            log.WriteLog("Argument 2 is invalid (value = " & functionData.Item(1).ToString() & ").  Original Input String = " & _originalInput, IPLogging.LogLevelEnum.Warning)
+            Throw (New System.Exception("Argument 2 is invalid (value = " & functionData.Item(1).ToString() & ").  Original Input String = " & _originalInput))
         End If
 
         isValid = True
