@@ -1,3 +1,6 @@
+Imports Microsoft.VisualBasic
+Imports System
+Imports System.Collections.Generic
 Imports System.Xml
 Imports Pellelix.QuickIntegrationKit
 Imports Pellelix.IP.Common
@@ -7,7 +10,7 @@ Imports Pellelix.IP.Common
 '''Issue Package object.  
 '''</summary> 
 <PellelixObject("Create List Item", Description:="Create new list item for a defined SharePoint list", ShowFilters:=False)> _
-Public Class CreateListItem
+Partial Public Class CreateListItem
     Implements IPellelixObject
 
     ''' <summary>
@@ -15,7 +18,7 @@ Public Class CreateListItem
     ''' field definitions, so what the activity exposes depends on the list schema read at
     ''' design time.
     ''' </summary>
-    Private log As New IPLogging("CreateListItem", "IP_SharePoint")
+    Private log As New IPLogging("CreateListItem", Common.IPLOGGING_APP_NAME)
 
     Private _Config As SharePointConfiguration
 
@@ -70,6 +73,9 @@ Public Class CreateListItem
             End Select
         Next
 
+        '  SearchResults
+        _designer.AddOutput("ID").AsNumber.WithDescription("ID of list item created.")
+
         _designer.AddOutput("SharePoint Site URL").AsString().WithDescription("SharePoint site url referenced.")
         _designer.AddOutput("Username").AsString().WithDescription("Username used to login to SharePoint.")
         _designer.AddOutput("Domain").AsString().WithDescription("Domain of username used to login to SharePoint.")
@@ -86,9 +92,18 @@ Public Class CreateListItem
     Private Sub AddProperties()
         log.StartMethod("AddProperties")
 
+        'Add the "Required" field
+        _designer.AddInput("Require New Item").AsBoolean.WithListBrowser("Yes", "No").NotRequired
+
+        'Add the "Validation Field" field
+        _designer.AddInput("Validation Field").NotRequired
+
+        'Add the "Validation Value" field
+        _designer.AddInput("Validation Value").NotRequired
+
         Dim list As New ArrayList
 
-        For Each item As XmlNode In _objCommon.UpdateableListFields
+        For Each item As XmlNode In _objCommon.CreateableListFields
             Dim isReadOnly As Boolean = False
             Dim isRequired As Boolean = False
 
@@ -231,7 +246,7 @@ Public Class CreateListItem
 
         ' The "New" batch is built from the captured properties. The rows SharePoint returns
         ' for it are kept in _items for PublishOutput.
-        _items = _objCommon.SharePointDomain.UpdateListRecord(_Config.List, _objCommon.GetCAMLBatchFromProperties("New"))
+        _items = _objCommon.SharePointDomain.CreateListRecord(_Config.List, _objCommon.GetCAMLBatchFromProperties("New"))
 
         log.EndMethod()
     End Sub
@@ -301,7 +316,6 @@ Public Class CreateListItem
     Private Sub PublishOutput()
         log.StartMethod("PublishOutput")
 
-        ' If the update returned no rows, nothing is published here, not even "Items Created".
         If Not IsNothing(_items) Then
             log.WriteLog("Publishing Items Created (value = " & _items.Count & ")")
             _response.Publish("Items Created", _items.Count)
@@ -357,6 +371,8 @@ Public Class CreateListItem
 
                 _response.Publish(output)
             Next
+        Else
+            _response.Publish("Items Updated", 0)
         End If
 
         log.EndMethod()
@@ -402,7 +418,7 @@ Public Class CreateListItem
 
         Dim reqProperties As New ArrayList
 
-        For Each field As XmlNode In _objCommon.UpdateableListFields
+        For Each field As XmlNode In _objCommon.CreateableListFields
             ' Required fields that were not supplied as inputs at all are not checked here.
             ' Only a supplied but empty value counts as missing.
             If _propertyNames.Contains(field.Attributes("Name").Value) Then
@@ -438,5 +454,83 @@ Public Class CreateListItem
     End Sub
 
 #End Region
+
+End Class
+
+Partial Public Class CreateListItem
+
+    Private Sub AddProperty(ByVal field As XmlNode)
+        log.StartMethod("AddProperty")
+        log.WriteLog("Field = " & field.OuterXml)
+
+        Select Case field.Attributes("Type").value.ToLower
+            Case "attachments"
+                'Do Nothing
+            Case "boolean"
+                _designer.AddInput(field.Attributes("Name").Value).AsBoolean.WithListBrowser("Yes", "No").NotRequired
+            Case "choice"
+                ' Each non-null choice node's text becomes one picklist entry, in the order
+                ' the choices are returned.
+                Dim choices As System.Xml.XmlNodeList = _objCommon.SharePointDomain.getChoices(field)
+                Dim listTypes As New ArrayList
+                For Each member As XmlNode In choices
+                    If Not IsNothing(member) Then
+                        log.WriteLog("Adding Property: " & field.Attributes("Name").Value & " (" & field.Attributes("DisplayName").Value & "), Picklist Value: " & member.InnerText)
+                        listTypes.Add(member.InnerText)
+                    End If
+                Next
+                _designer.AddInput(field.Attributes("Name").Value).WithListBrowser(listTypes).NotRequired
+            Case "counter"
+                _designer.AddInput(field.Attributes("Name").Value).NotRequired
+            Case "datetime"
+                _designer.AddInput(field.Attributes("Name").Value).WithDateTimeBrowser.NotRequired
+            Case Else
+                _designer.AddInput(field.Attributes("Name").Value).NotRequired
+        End Select
+
+        log.EndMethod()
+    End Sub
+
+    Private Sub ValidateBooleanProperty(ByVal strPropertyField As String, ByVal propertyValue As String)
+        log.StartMethod("ValidateBooleanProperty")
+        Dim blnValidProperty As Boolean = False
+        'Place Validation Code Here
+
+        If blnValidProperty = False Then
+            Dim strMessage As String = "Invalid input of value ("
+            strMessage += _properties(strPropertyField) + ") for property field (" + strPropertyField + "), value must be boolean."
+            log.WriteLog(strMessage, Common.IPLogging.LogLevelEnum.logError)
+            Throw New Exception(strMessage)
+        End If
+        log.EndMethod()
+    End Sub
+
+    Private Sub ValidateDateTimeProperty(ByVal strPropertyField As String, ByVal propertyValue As String)
+        log.StartMethod("ValidateDateTimeProperty")
+        Dim blnValidProperty As Boolean = False
+        'Place Validation Code Here
+
+        If blnValidProperty = False Then
+            Dim strMessage As String = "Invalid input of value ("
+            strMessage += _properties(strPropertyField) + ") for property field (" + strPropertyField + "), value must be datetime."
+            log.WriteLog(strMessage, Common.IPLogging.LogLevelEnum.logError)
+            Throw New Exception(strMessage)
+        End If
+        log.EndMethod()
+    End Sub
+
+    Private Sub ValidateNumberProperty(ByVal strPropertyField As String, ByVal propertyValue As String)
+        log.StartMethod("ValidateNumberProperty")
+        Dim blnValidProperty As Boolean = False
+        'Place Validation Code Here
+
+        If blnValidProperty = False Then
+            Dim strMessage As String = "Invalid input of value ("
+            strMessage += _properties(strPropertyField) + ") for property field (" + strPropertyField + "), value must be number."
+            log.WriteLog(strMessage, Common.IPLogging.LogLevelEnum.logError)
+            Throw New Exception(strMessage)
+        End If
+        log.EndMethod()
+    End Sub
 
 End Class

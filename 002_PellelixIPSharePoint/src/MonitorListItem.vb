@@ -35,7 +35,7 @@ Public Class MonitorListItem
     ''' This is set when the object is created, so the first poll window runs from object
     ''' creation to the first query. _startDate is overwritten from it before it is ever used.
     ''' </summary>
-    Private _endDate As Date = Date.Now
+    Private _endDate As Date = Date.UtcNow
 
 #End Region
 
@@ -249,7 +249,7 @@ Public Class MonitorListItem
             End If
 
             ' End date should be re-assigned in case this is a new loop iteration
-            _endDate = Date.Now
+            _endDate = Date.UtcNow
 
             ' Errors from SharePoint are logged and not rethrown, so a temporary outage does
             ' not end the monitor.

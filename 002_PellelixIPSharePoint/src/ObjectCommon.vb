@@ -70,6 +70,11 @@ Public Class ObjectCommon
             _updateableListFields = value
         End Set
     End Property
+    Public ReadOnly Property CreateableListFields() As XmlNodeList
+        Get
+            Return _updateableListFields
+        End Get
+    End Property
     Public Property OutputListFields() As XmlNodeList
         Get
             Return _outputListFields
@@ -277,14 +282,18 @@ Public Class ObjectCommon
         'Determine the base CAML Operator from the Relation property of the provided filter
         '-----
         Select Case filter.Relation
-            Case Relation.Equals
+            Case Relation.Equal
                 result = "<Eq>"
-            Case Relation.NotEquals
+            Case Relation.NotEqual
                 result = "<Neq>"
             Case Relation.Contains
                 result = "<Contains>"
             Case Relation.StartsWith
                 result = "<BeginsWith>"
+            Case Relation.DoesNotStartWith
+                ' CAML has no negated BeginsWith: below the value here, or from the next prefix
+                ' up, added by GetCAMLQueryFromFilters.
+                result = "<Lt>"
             Case Relation.GreaterThan
                 result = "<Gt>"
             Case Relation.GreaterThanOrEqual
@@ -385,6 +394,10 @@ Public Class ObjectCommon
                     Case Else
                         filterValue = ReplaceXMLSpecialCharacters(filter.Value.AsString)
                         filterCamlExp = filterOperator & "<FieldRef Name='" & fld.Attributes("Name").Value & "' /><Value Type='" & fld.Attributes("Type").Value & "'>" & filterValue & "</Value>" & filterCloser
+                        If filter.Relation = Relation.DoesNotStartWith AndAlso filterValue <> String.Empty Then
+                            filterValue = ReplaceXMLSpecialCharacters(Left(filter.Value.AsString, Len(filter.Value.AsString) - 1) & ChrW(AscW(Right(filter.Value.AsString, 1)) + 1))
+                            filterCamlExp = "<Or>" & filterCamlExp & "<Geq><FieldRef Name='" & fld.Attributes("Name").Value & "' /><Value Type='" & fld.Attributes("Type").Value & "'>" & filterValue & "</Value></Geq></Or>"
+                        End If
                 End Select
                 result = result + filterCamlExp
 

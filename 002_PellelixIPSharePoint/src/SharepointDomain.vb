@@ -202,6 +202,12 @@ Public Class SharepointDomain
         Me.log.EndMethod()
         Return result
     End Function
+    ''' <summary>
+    ''' Sends a "New" batch and returns the rows written, as UpdateListRecord does.
+    ''' </summary>
+    Public Function CreateListRecord(ByVal list As String, ByVal updates As String) As XmlNodeList
+        Return Me.UpdateListRecord(list, updates)
+    End Function
     Public Function UpdateListItems(ByVal list As String, ByVal updates As XmlNode) As XmlNode
         log.StartMethod("UpdateListItems")
         Dim node As XmlNode = Nothing
@@ -508,13 +514,13 @@ Public Class SharepointDomain
             wc.Headers.Add("Content-Type", "application/x-vermeer-urlencoded")
             wc.Headers.Add("X-Vermeer-Content-Type", "application/x-vermeer-urlencoded")
             Dim response As String = Encoding.UTF8.GetString( _
-                wc.UploadData(_siteUrl & "/_vti_bin/_vti_aut/author.dll", "POST", Encoding.UTF8.GetBytes(str)))
+                wc.UploadData(_siteUrl & "_vti_bin/_vti_aut/author.dll", "POST", Encoding.UTF8.GetBytes(str)))
             log.WriteLog("Result = " & response)
             ' Every exception in this block, including the one thrown for an unexpected
             ' response, is rewrapped by the catch below with the caller's url.
             If Regex.Matches(response, "<p>message=successfully removed documents\n" _
                     & "<p>removed_docs=\n<ul>\n<ul>\n" _
-                    & "<li>document_name=" & Replace(url64, _siteUrl, String.Empty)).Count = 0 Then
+                    & "<li>document_name=" & Replace(url64, _siteUrl, String.Empty)).Count > 0 Then
                 result = True
             Else
                 Throw New Exception("Error deleting file: " & url64 & vbCrLf & response)

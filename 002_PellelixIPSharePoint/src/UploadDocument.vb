@@ -92,7 +92,7 @@ Public Class UploadDocument
 
         ' "Reports" becomes "Reports/a.docx" for source file a.docx; with no folder the name
         ' alone is used.
-        If _propertyNames.Contains("Destination Folder") Then
+        If _propertyNames.Contains("Destination Folder") AndAlso _properties("Destination Folder") <> String.Empty Then
             _desitinationFolder = _properties("Destination Folder")
             If _desitinationFolder(_desitinationFolder.Length - 1) <> "/" Then
                 _desitinationFolder &= "/"
