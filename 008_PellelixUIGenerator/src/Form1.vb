@@ -110,6 +110,7 @@ Public Class Form1
 
     Private Sub GetDetailsPolicy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GetDetailsPolicy.Click
         ' Will retrieve the details for the selected policy
+        If PolicyTree.SelectedNode Is Nothing Then Exit Sub
 
         'Clearing up the fields
         DetailsName.Text = PolicyTree.SelectedNode.Text
