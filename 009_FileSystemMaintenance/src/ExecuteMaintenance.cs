@@ -157,6 +157,8 @@ namespace FileSystemMaintenance
 			string localPathPartOne = "";
 			string localPathPartTwo = "";
 
+			//Mono gives the path with '/' separators; read it with '\' as Windows gives it
+			path = path.Replace(Path.DirectorySeparatorChar, '\\');
 			localPathIndex = path.IndexOf(@"$\");
 			localPathPartOne = path.Substring(localPathIndex - 1, 1) + ":";
 			localPathPartTwo = path.Substring(localPathIndex + 1, (path.Length - localPathIndex - 1));

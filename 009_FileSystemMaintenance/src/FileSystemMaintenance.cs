@@ -125,6 +125,8 @@ namespace FileSystemMaintenance
 			string dacLogs = @"\Common Files\Pellelix Software\Pellelix Integration Server\Shared\Logs";
 
 			//Add the OIS Footprint (default) File and Directory Locations to the OIS File and Directories Dictionary
+			//(anew: Design and Execute may run on one instance)
+			oisFPFileDirs.Clear();
 			oisFPFileDirs.Add("01 Action Server Logs", programFilesDir + actionServerLogs);
 			oisFPFileDirs.Add("02 Management Server Logs", programFilesDir + managementServerLogs);
 			oisFPFileDirs.Add("03 Client Logs", programFilesDir + clientLogs);
@@ -413,9 +415,7 @@ namespace FileSystemMaintenance
 			else
 			{
 				// Any functionality other than "File and Directory Maintenance" takes the
-				// footprint numbering. The counts start at 6 and 1 so the last field number
-				// processed is the prefilled count plus the filled fields: two filled fields after
-				// 06 give 8, so 07 and 08 are processed.
+				// footprint numbering. The counts start at 6 and 1 for the prefilled fields.
 				fileDirStartCount = 7;
 				subDirStartCount = 2;
 				fileDelCount = 6;
@@ -478,8 +478,8 @@ namespace FileSystemMaintenance
 
 			#region Execute File and Directory Maintenance
 
-			//Process the File Deletion for each of the Passed in File Directories
-			for (int i = fileDirStartCount; i <= fileDelCount; i++)
+			//Process the File Deletion for each of the Passed in File Directories; empty fields between them are skipped
+			for (int i = fileDirStartCount; i <= fileDirFieldCount; i++)
 			{
 				//Convert the i variable to a string and then add the padding with leading 0s
 				paddedFormatFileDirFieldCount = i.ToString().PadLeft(fileDirPadValue, '0');
@@ -493,6 +493,7 @@ namespace FileSystemMaintenance
 
 				//Populate the File Directory
 				workingFileDir = request.Inputs[workingFileDirName].AsString();
+				if (workingFileDir.Length == 0) { continue; }
 				
 				//Populate the DirectoryInfo Object for the Local Files
 				DirectoryInfo workFileDir = new DirectoryInfo(workingFileDir);
@@ -533,8 +534,8 @@ namespace FileSystemMaintenance
 
 			#region Execute Subdirectory Maintenance
 
-			//Process the Folder Deletion for each of the Passed in Subdirectories
-			for (int i = subDirStartCount; i <= subDelCount; i++)
+			//Process the Folder Deletion for each of the Passed in Subdirectories; empty fields between them are skipped
+			for (int i = subDirStartCount; i <= subDirFieldCount; i++)
 			{
 				//Convert the i variable to a string and then add the padding with leading 0s
 				paddedFormatSubDirFieldCount = i.ToString().PadLeft(subDirPadValue, '0');
@@ -544,6 +545,7 @@ namespace FileSystemMaintenance
 
 				//Populate the Subdirectory Directory
 				workingSubDir = request.Inputs[workingSubDirName].AsString();
+				if (workingSubDir.Length == 0) { continue; }
 				
 				//Populate the DirectoryInfo Object for the Local Files
 				DirectoryInfo workSubDir = new DirectoryInfo(workingSubDir);

@@ -9,9 +9,8 @@ namespace MultiServerWMIQuery
     {
         public ProcessCountInfoAdapter(string result)
         {
-            // Expects "count-server", e.g. "007-web01" gives count 7 and server "web01". A server
-            // name holding '-' keeps only its first part.
-            string[] d = result.Split('-');
+            // Expects "count-server", e.g. "007-web01" gives count 7 and server "web01".
+            string[] d = result.Split(new[] { '-' }, 2);
 
             processCount = Convert.ToInt32(d[0]);
             server = d[1];
