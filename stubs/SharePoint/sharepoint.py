@@ -149,6 +149,7 @@ def update_list_items(lst, batch):
         try:
             if cmd == "New":
                 item = {"ID": str(lst["next"]), "Created": now(), "Modified": now(), "Attachments": "0"}
+                item.update((f["Name"], f["Default"]) for f in lst["fields"] if "Default" in f)
                 set_fields(lst, item, method)
                 lst["next"] += 1
                 lst["items"][item["ID"]] = item
@@ -286,8 +287,11 @@ class Handler(BaseHTTPRequestHandler):
 
     def do_POST(self):
         body = self.body()
-        if self.path.split("?")[0].rstrip("/").endswith("_vti_bin/_vti_aut/author.dll"):
+        path = self.path.split("?")[0].lower()
+        if path == "/_vti_bin/_vti_aut/author.dll":
             return self.author(body.decode("utf-8"))
+        if path not in ("/_vti_bin/lists.asmx", "/_vti_bin/views.asmx"):
+            return self.reply(404, "404 NOT FOUND", "text/plain")
         try:
             envelope = ET.fromstring(body)
             request = list(child(envelope, "Body"))[0]
