@@ -6,6 +6,7 @@ cd "$(dirname "$0")"
 export MONO_IOMAP=all DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
 dotnet build PellelixSuite.slnx -v q -nologo || { echo "0 passed, 1 failed"; exit 1; }
 bash stubs/SqlServer/start.sh || { echo "0 passed, 1 failed"; exit 1; }
+bash stubs/SharePoint/start.sh || { echo "0 passed, 1 failed"; exit 1; }
 bash stubs/AdminShares/start.sh localhost fs-01 || { echo "0 passed, 1 failed"; exit 1; }
 log=$(mktemp)
 dotnet test PellelixSuite.slnx --no-build -nologo 2>&1 | tee "$log"
