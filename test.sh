@@ -8,6 +8,9 @@ dotnet build PellelixSuite.slnx -v q -nologo || { echo "0 passed, 1 failed"; exi
 bash stubs/SqlServer/start.sh || { echo "0 passed, 1 failed"; exit 1; }
 bash stubs/SharePoint/start.sh || { echo "0 passed, 1 failed"; exit 1; }
 bash stubs/AdminShares/start.sh localhost fs-01 || { echo "0 passed, 1 failed"; exit 1; }
+bash stubs/OpConsoleBridge/start.sh || { echo "0 passed, 1 failed"; exit 1; }
+# The WinForms tests (007, 008) need a display: a private Xvfb unless one is set.
+[ -n "${DISPLAY:-}" ] || { Xvfb :99 -screen 0 1024x768x24 -nolisten tcp >/dev/null 2>&1 & trap "kill $!" EXIT; export DISPLAY=:99; sleep 1; }
 log=$(mktemp)
 dotnet test PellelixSuite.slnx --no-build -nologo 2>&1 | tee "$log"
 status=${PIPESTATUS[0]}
