@@ -114,6 +114,7 @@ namespace SqlServer
         readonly TcpClient client;
         readonly NetworkStream stream;
         MySqlConnection db;
+        string database;
         int packetSize = 4096;
         byte packetId;
 
@@ -155,6 +156,8 @@ namespace SqlServer
                 var body = new byte[(header[2] << 8 | header[3]) - 8];
                 if (!Fill(body)) { data = null; return 0; }
                 message.Write(body, 0, body.Length);
+                // A pooled connection handed out again comes with "reset connection": back to the login's database.
+                if ((header[1] & 0x18) != 0 && db != null) db.ChangeDatabase(database);
             } while ((header[1] & 1) == 0);
             data = message.ToArray();
             return type;
@@ -211,7 +214,8 @@ namespace SqlServer
         bool Login(byte[] d)
         {
             bool integrated = (d[25] & 0x80) != 0;
-            string user = Field(d, 40), database = Field(d, 68);
+            string user = Field(d, 40);
+            database = Field(d, 68);
             var pw = new byte[BitConverter.ToUInt16(d, 46) * 2];
             for (int i = 0; i < pw.Length; i++)
             {
@@ -266,6 +270,8 @@ namespace SqlServer
                 var cmd = new MySqlCommand(sql, db);
                 if (parameters != null) cmd.Parameters.AddRange(parameters.ToArray());
                 int affected = Results(cmd, t, 0xFD);
+                if (Regex.IsMatch(sql, @"^\s*use\s", RegexOptions.IgnoreCase))
+                    t.EnvChange(1, (string)new MySqlCommand("SELECT DATABASE()", db).ExecuteScalar(), database);
                 if (Dml.IsMatch(sql) && affected >= 0) t.Done(0xFD, 0x10, 0xC3, affected);
                 else t.Done(0xFD, 0, 0, 0);
             }
@@ -283,7 +289,9 @@ namespace SqlServer
                     if (r.FieldCount == 0) continue;
                     var rows = new List<object[]>();
                     while (r.Read()) { var row = new object[r.FieldCount]; r.GetValues(row); rows.Add(row); }
-                    var types = Enumerable.Range(0, r.FieldCount).Select(r.GetFieldType).ToArray();
+                    // A BIGINT column whose values all fit (COUNT(*), for one) goes out as INT, as SQL Server's would.
+                    var types = Enumerable.Range(0, r.FieldCount).Select(i => r.GetFieldType(i) == typeof(long)
+                        && rows.All(row => row[i] is DBNull || (long)row[i] == (int)(long)row[i]) ? typeof(int) : r.GetFieldType(i)).ToArray();
                     var plp = Enumerable.Range(0, r.FieldCount).Select(i => rows.Any(row => row[i] is string && ((string)row[i]).Length > 4000 || row[i] is byte[] && ((byte[])row[i]).Length > 8000)).ToArray();
                     t.Write((byte)0x81); t.Write((ushort)r.FieldCount);
                     for (int i = 0; i < r.FieldCount; i++)
@@ -333,6 +341,8 @@ namespace SqlServer
                 var declared = new List<KeyValuePair<string, string>>();
                 using (var r = procedure.ExecuteReader())
                     while (r.Read()) declared.Add(new KeyValuePair<string, string>(r.GetString(0), r.GetString(1)));
+                if (declared.Count > 0 && parameters.Any(x => !declared.Any(y => string.Equals(x.Name.TrimStart('@'), y.Key, StringComparison.OrdinalIgnoreCase))))
+                { t.Error(8144, 16, "Procedure or function " + name + " has too many arguments specified."); t.Done(0xFE, 2, 0, 0); return t.Bytes; }
                 var call = new MySqlCommand("", db);
                 var arguments = new List<string>();
                 var outputs = new List<KeyValuePair<string, Parameter>>();
@@ -427,16 +437,30 @@ namespace SqlServer
             }
         }
 
-        static readonly Regex Tsql = new Regex(@"(?<s>'(?:[^']|'')*')|N(?<s>'(?:[^']|'')*')|\[(?<id>[^\]]*)\]|\bdbo\.|(?<f>\bGETDATE\(\)|\bISNULL\(|\bLEN\(|\bNEWID\(\))|\bSET\s+NOCOUNT\s+(ON|OFF)\b;?", RegexOptions.IgnoreCase);
+        static readonly Regex Tsql = new Regex(@"(?<s>'(?:[^']|'')*')|N(?<s>'(?:[^']|'')*')|\[dbo\]\.|\[(?<id>[^\]]*)\]|\bdbo\.|(?<f>\bGETDATE\(\)|\bISNULL\(|\bLEN\(|\bNEWID\(\))|\bSET\s+NOCOUNT\s+(ON|OFF)\b;?", RegexOptions.IgnoreCase);
         static readonly Dictionary<string, string> Functions = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase)
             { { "GETDATE()", "NOW()" }, { "ISNULL(", "IFNULL(" }, { "LEN(", "CHAR_LENGTH(" }, { "NEWID()", "UUID()" } };
 
-        /// <summary>T-SQL to MariaDB: strings and N'' strings, [names], dbo., a few functions, SET NOCOUNT.</summary>
+        // 015: "alias=object_definition(object_id(name))" reads a procedure's body, and "CREATE PROC name
+        // @p type, ... AS BEGIN body END" makes a MariaDB procedure that copies each parameter into the
+        // @ variable its body uses.
+        static readonly Regex ObjectDefinition = new Regex(@"(?<a>\w+)\s*=\s*object_definition\(\s*object_id\((?<x>[^()]*)\)\s*\)", RegexOptions.IgnoreCase);
+        static readonly Regex CreateProc = new Regex(@"^\s*CREATE\s+PROC(EDURE)?\s+(?<name>\S+)\s+(?<p>@.*?)?\s*AS\s+BEGIN\b(?<body>.*)\bEND\s*$", RegexOptions.IgnoreCase | RegexOptions.Singleline);
+        static readonly Regex ProcParameter = new Regex(@"@(?<n>\w+)\s+(?<t>[^,]+)");
+
+        /// <summary>T-SQL to MariaDB: strings and N'' strings, [names], dbo., a few functions, SET NOCOUNT,
+        /// object_definition and CREATE PROC.</summary>
         static string Translate(string sql)
         {
-            return Tsql.Replace(sql, m => m.Groups["s"].Success ? m.Groups["s"].Value
+            sql = ObjectDefinition.Replace(sql, "(SELECT ROUTINE_DEFINITION FROM information_schema.ROUTINES WHERE ROUTINE_SCHEMA = DATABASE() AND ROUTINE_NAME = SUBSTRING_INDEX(${x}, '.', -1)) AS ${a}");
+            sql = Tsql.Replace(sql, m => m.Groups["s"].Success ? m.Groups["s"].Value
                 : m.Groups["id"].Success ? "`" + m.Groups["id"].Value + "`"
                 : m.Groups["f"].Success ? Functions[m.Groups["f"].Value.ToUpper()] : "");
+            var proc = CreateProc.Match(sql);
+            if (!proc.Success) return sql;
+            var parameters = ProcParameter.Matches(proc.Groups["p"].Value).Cast<Match>().ToList();
+            return "CREATE PROCEDURE " + proc.Groups["name"].Value + "(" + string.Join(", ", parameters.Select(m => "IN " + m.Groups["n"].Value + " " + m.Groups["t"].Value.Trim()))
+                + ") BEGIN " + string.Concat(parameters.Select(m => "SET @" + m.Groups["n"].Value + " = " + m.Groups["n"].Value + "; ")) + proc.Groups["body"].Value + " END";
         }
     }
 }

@@ -18,8 +18,8 @@ mysql <<SQL
 CREATE DATABASE IF NOT EXISTS Pellelix;
 CREATE USER IF NOT EXISTS 'pellelix'@'localhost' IDENTIFIED BY '$PASSWORD';
 CREATE USER IF NOT EXISTS 'pellelix'@'127.0.0.1' IDENTIFIED BY '$PASSWORD';
-GRANT ALL ON Pellelix.* TO 'pellelix'@'localhost';
-GRANT ALL ON Pellelix.* TO 'pellelix'@'127.0.0.1';
+GRANT ALL ON \`Pellelix%\`.* TO 'pellelix'@'localhost';
+GRANT ALL ON \`Pellelix%\`.* TO 'pellelix'@'127.0.0.1';
 SQL
 mysql Pellelix < stubs/SqlServer/Pellelix.sql
 mysql Pellelix < 016_StandardOISLogging/sql/STANDARD_OIS_LOGGING.sql
