@@ -4,10 +4,13 @@
 set -uo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
+export PATH="$PWD/stubs/.tools:$PWD/stubs/SCCM:$PATH" COMSPEC="$PWD/stubs/CLI/cmd"
+[ -x stubs/.tools/pwsh ] || dotnet tool install --tool-path stubs/.tools PowerShell --version 7.6.10 >/dev/null || { echo "0 passed, 1 failed"; exit 1; }
 dotnet build PellelixSuite.slnx -v q -nologo || { echo "0 passed, 1 failed"; exit 1; }
 bash stubs/SqlServer/start.sh || { echo "0 passed, 1 failed"; exit 1; }
 bash stubs/SharePoint/start.sh || { echo "0 passed, 1 failed"; exit 1; }
 bash stubs/AdminShares/start.sh localhost fs-01 || { echo "0 passed, 1 failed"; exit 1; }
+bash stubs/CLI/start.sh . tests/CSharp.Tests/bin/Debug/net48 || { echo "0 passed, 1 failed"; exit 1; }
 bash stubs/OpConsoleBridge/start.sh || { echo "0 passed, 1 failed"; exit 1; }
 # The WinForms tests (007, 008) need a display: a private Xvfb unless one is set.
 [ -n "${DISPLAY:-}" ] || { Xvfb :99 -screen 0 1024x768x24 -nolisten tcp >/dev/null 2>&1 & trap "kill $!" EXIT; export DISPLAY=:99; sleep 1; }

@@ -14,13 +14,14 @@ namespace QIK.ExecutePS
 	class PSConnectAndExecute
 	{
         /// <summary>
-        /// Replaces every write-host, in any case, with an assignment to $writehost and emits
-        /// $writehost at the end, so only the last assigned value is returned. Matching is plain
+        /// Replaces every write-host, in any case, with an assignment of its arguments joined by
+        /// spaces to $writehost and emits $writehost at the end, so only the last assigned value
+        /// is returned. Matching is plain
         /// text, so the word inside strings or names is replaced too.
         /// </summary>
         public string WriteHostPS(string psScript)
         {
-            string modScript = Regex.Replace(psScript, Regex.Escape("write-host"), "$writehost=",
+            string modScript = Regex.Replace(psScript, Regex.Escape("write-host"), "$writehost=& { \"$args\" }",
                             RegexOptions.IgnoreCase);
 
             // Appended on its own line so the final variable output cannot join the script's last

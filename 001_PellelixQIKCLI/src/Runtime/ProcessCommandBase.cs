@@ -20,7 +20,7 @@ namespace Pellelix.QIK.CLI.Runtime
             : base(rawArguments)
         {
             _startInfo = new ProcessStartInfo();
-            _startInfo.FileName = string.Format("\"{0}\"", fileName);
+            _startInfo.FileName = fileName;
             _startInfo.Arguments = rawArguments;
 
             _startInfo.UseShellExecute = false;
@@ -38,7 +38,7 @@ namespace Pellelix.QIK.CLI.Runtime
         [PellelixOutput("Command Line")]
         public string CommandLine
         {
-            get { return string.Format("{0} {1}", _startInfo.FileName, PublishedArguments); }
+            get { return string.Format("\"{0}\" {1}", _startInfo.FileName, PublishedArguments); }
         }
 
         [PellelixOutput("Standard Output")]
@@ -89,7 +89,7 @@ namespace Pellelix.QIK.CLI.Runtime
                 process.BeginOutputReadLine();
                 process.BeginErrorReadLine();
 
-                if (!process.HasExited) process.WaitForExit();
+                process.WaitForExit();
 
                 _resultInfo.ExitCode = process.ExitCode;
             }

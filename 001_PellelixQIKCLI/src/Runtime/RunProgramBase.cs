@@ -1,5 +1,3 @@
-using Pellelix.QIK.CLI.Interfaces;
-
 namespace Pellelix.QIK.CLI.Runtime
 {
     /// <summary>

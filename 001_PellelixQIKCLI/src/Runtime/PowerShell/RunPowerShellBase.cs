@@ -58,7 +58,7 @@ namespace Pellelix.QIK.CLI.Runtime.PowerShell
 
         private static IEnumerable<string> GetResults(IEnumerable<PSObject> results)
         {
-            foreach (var result in results) yield return result.ToString();
+            foreach (var result in results) yield return (result == null) ? string.Empty : result.ToString();
         }
 
         private IEnumerable<ReadPowerShellProperty> PowerShellProperties
@@ -73,7 +73,7 @@ namespace Pellelix.QIK.CLI.Runtime.PowerShell
 
         private void PublishProperties(IPellelixResponse response, IEnumerable<PSObject> results)
         {
-            foreach (var result in results) response.Publish(GetPropertyData(result));
+            foreach (var result in results) if (result != null) response.Publish(GetPropertyData(result));
         }
 
         private IDictionary GetPropertyData(PSObject result)
