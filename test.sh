@@ -12,8 +12,11 @@ bash stubs/SharePoint/start.sh || { echo "0 passed, 1 failed"; exit 1; }
 bash stubs/AdminShares/start.sh localhost fs-01 || { echo "0 passed, 1 failed"; exit 1; }
 bash stubs/CLI/start.sh . tests/CSharp.Tests/bin/Debug/net48 || { echo "0 passed, 1 failed"; exit 1; }
 bash stubs/OpConsoleBridge/start.sh || { echo "0 passed, 1 failed"; exit 1; }
-# The WinForms tests (007, 008) need a display: a private Xvfb unless one is set.
-[ -n "${DISPLAY:-}" ] || { Xvfb :99 -screen 0 1024x768x24 -nolisten tcp >/dev/null 2>&1 & trap "kill $!" EXIT; export DISPLAY=:99; sleep 1; }
+# The WinForms tests (007, 008) need a display: a private Xvfb on a free display unless one is set.
+if [ -z "${DISPLAY:-}" ]; then
+  xd=$(mktemp); Xvfb -displayfd 3 -screen 0 1024x768x24 -nolisten tcp 3>"$xd" 2>/dev/null & trap "kill $!" EXIT
+  for _ in $(seq 50); do [ -s "$xd" ] && break; sleep 0.1; done; export DISPLAY=:$(cat "$xd")
+fi
 log=$(mktemp)
 dotnet test PellelixSuite.slnx --no-build -nologo 2>&1 | tee "$log"
 status=${PIPESTATUS[0]}
