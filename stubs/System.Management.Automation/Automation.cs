@@ -86,8 +86,8 @@ namespace System.Management.Automation
     static class Pwsh
     {
         // Reads the script from standard input, runs it, and writes each output object ($null as
-        // Null) with its text and properties to the file OUTPUT. Write-Host
-        // text is not output, as under a hosting application; a terminating error ends with exit 1.
+        // Null) with its text and properties to the file OUTPUT. Write-Host text is not output, as
+        // under a hosting application; a terminating error ends with exit 1.
         const string Wrapper = @"
 $text = [Console]::In.ReadToEnd()
 function Esc($s) { [Security.SecurityElement]::Escape([string]$s) }
