@@ -270,9 +270,6 @@ Public Class ObjectCommon
 
         log.EndMethod()
     End Function
-    ''' <summary>
-    ''' A relation with no case below returns an empty string.
-    ''' </summary>
     Private Function GetCAMLOperatorFromFilterRelation(ByVal filter As IFilterCriteria) As String
         log.StartMethod("GetCAMLOperatorFromFilterRelation")
 

@@ -125,8 +125,6 @@ namespace FileSystemMaintenance
 			string dacLogs = @"\Common Files\Pellelix Software\Pellelix Integration Server\Shared\Logs";
 
 			//Add the OIS Footprint (default) File and Directory Locations to the OIS File and Directories Dictionary
-			//(anew: Design and Execute may run on one instance)
-			oisFPFileDirs.Clear();
 			oisFPFileDirs.Add("01 Action Server Logs", programFilesDir + actionServerLogs);
 			oisFPFileDirs.Add("02 Management Server Logs", programFilesDir + managementServerLogs);
 			oisFPFileDirs.Add("03 Client Logs", programFilesDir + clientLogs);

@@ -132,8 +132,11 @@ namespace OISMSSQL
             {
                 scriptno = i.ToString().PadLeft(padValue, '0');
                 baleet = "SQL Script " + scriptno;
-                if (request.Inputs[baleet].AsString().Length == 0) continue;
-                // An empty or invalid path makes FileInfo throw ArgumentException.
+                if (request.Inputs[baleet].AsString().Length == 0)
+                {
+                    continue;
+                }
+                // An invalid path makes FileInfo throw ArgumentException.
                 System.IO.FileInfo sqlScriptFile = new System.IO.FileInfo(request.Inputs[baleet].AsString());
                 sqlScriptName = sqlScriptFile.Name;
                 // The trailing backslash matches the Path format used by the XML activity.

@@ -160,7 +160,10 @@ namespace OISMSSQL
             for (int j = 1; j <= queryCount; j++)
             {
                 zero = j.ToString().PadLeft(padValue, '0');
-                if ((request.Inputs[zero + " SQL Query"].AsString().Length == 0) || (request.Inputs[zero + " SQL Dataset Name"].AsString().Length == 0)) continue;
+                if ((request.Inputs[zero + " SQL Query"].AsString().Length == 0) || (request.Inputs[zero + " SQL Dataset Name"].AsString().Length == 0))
+                {
+                    continue;
+                }
                 string xmlOutputPath;
                 if (xmlFileOutput == true)
                 {

@@ -16,8 +16,7 @@ namespace QIK.ExecutePS
         /// <summary>
         /// Replaces every write-host, in any case, with an assignment of its arguments joined by
         /// spaces to $writehost and emits $writehost at the end, so only the last assigned value
-        /// is returned. Matching is plain
-        /// text, so the word inside strings or names is replaced too.
+        /// is returned. Matching is plain text, so the word inside strings or names is replaced too.
         /// </summary>
         public string WriteHostPS(string psScript)
         {

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using Pellelix.IntegrationPack.Core;
 using Pellelix.QuickIntegrationKit;
 
 using System.IO;

@@ -241,7 +241,8 @@ namespace HostRunner
             }
 
             object instance = Activator.CreateInstance(activity);
-            foreach (var property in activity.GetProperties().Where(p => p.IsDefined(typeof(PellelixConfigurationAttribute), true)))
+            var configurations = activity.GetProperties().Where(p => p.IsDefined(typeof(PellelixConfigurationAttribute), true)).ToList();
+            foreach (var property in configurations)
             {
                 object configuration = property.GetValue(instance, null) ?? Activator.CreateInstance(property.PropertyType);
                 Fill(configuration, values, true);
@@ -253,6 +254,11 @@ namespace HostRunner
             {
                 var designer = new Designer();
                 pellelixObject.Design(designer);
+                // The host designs and runs an activity on separate instances, each given the configuration.
+                object designed = instance;
+                instance = Activator.CreateInstance(activity);
+                foreach (var property in configurations) property.SetValue(instance, property.GetValue(designed, null), null);
+                pellelixObject = (IPellelixObject)instance;
                 var inputs = new Inputs();
                 foreach (var input in designer.Inputs)
                 {

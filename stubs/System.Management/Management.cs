@@ -11,7 +11,7 @@ using System.Text.RegularExpressions;
 
 namespace System.Management
 {
-    public enum ImpersonationLevel { Default = 0, Impersonate = 3 }
+    public enum ImpersonationLevel { Impersonate = 3 }
 
     public enum TextFormat { Mof = 0 }
 
@@ -40,7 +40,7 @@ namespace System.Management
     public class ObjectQuery
     {
         public ObjectQuery(string query) { QueryString = query; }
-        public string QueryString { get; set; }
+        public string QueryString { get; private set; }
     }
 
     public class ManagementObjectCollection : IEnumerable

@@ -51,11 +51,12 @@ namespace CSharp.Tests
             Run(Setting(proc), CommandType.StoredProcedure, Setting("ProcStoreParameter"), policy);
         }
 
-        static Guid Policy(string deleted)
+        static Guid Policy(bool deleted)
         {
             Guid id = Guid.NewGuid();
-            Run("INSERT INTO POLICIES (UniqueID, ParentID, Name, Deleted) VALUES (@id, @parent, @name, " + deleted + ")", CommandType.Text,
-                "@id", id.ToString(), "@parent", Guid.NewGuid().ToString(), "@name", "Recycle | test");
+            Run("INSERT INTO POLICIES (UniqueID, ParentID, Name, Deleted) VALUES (@id, @parent, @name, @deleted)", CommandType.Text,
+                "@id", id.ToString(), "@parent", Guid.NewGuid().ToString(), "@name", "Recycle | test",
+                "@deleted", deleted ? (object)DateTime.Now : DBNull.Value);
             return id;
         }
 
@@ -78,7 +79,7 @@ namespace CSharp.Tests
         [Fact]
         public void RestoreTakesThePolicyOffTheList()
         {
-            Guid id = Policy("GETDATE()");
+            Guid id = Policy(true);
             Assert.Contains(id.ToString().ToUpper(), Run(Setting("SQLQuery"), CommandType.Text));
             Execute("ProcStoreNameRestore", id);
             Assert.DoesNotContain(id.ToString().ToUpper(), Run(Setting("SQLQuery"), CommandType.Text));
@@ -89,7 +90,7 @@ namespace CSharp.Tests
         [Fact]
         public void DeleteRemovesOnlyAFlaggedPolicyWithItsObjects()
         {
-            Guid flagged = Policy("GETDATE()"), kept = Policy("NULL"), item = Guid.NewGuid();
+            Guid flagged = Policy(true), kept = Policy(false), item = Guid.NewGuid();
             Run("INSERT INTO OBJECTS (UniqueID, ParentID, ObjectType, Name) VALUES (@id, @parent, @type, 'Custom Start')", CommandType.Text,
                 "@id", item.ToString(), "@parent", flagged.ToString(), "@type", Guid.NewGuid().ToString());
             Execute("ProcStoreName", flagged);

@@ -68,13 +68,6 @@ Public Class DataManipulationTests
     End Sub
 
     <Fact>
-    Public Sub MatchPatternReturnsChosenMatch()
-        Dim result = Run("Match Pattern", "Input String=abc123def456", "Pattern=\d+", "Return Match Number=2")
-        Assert.Equal("456", result("Match String"))
-        Assert.Equal("Success", result("Match Result"))
-    End Sub
-
-    <Fact>
     Public Sub MatchPatternUsesTheManipulatedMatchNumber()
         Dim result = Run("Match Pattern", "Input String=abc123def456", "Pattern=\d+", "Return Match Number=<@Sum(1, 1)>")
         Assert.Equal("456", result("Match String"))

@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms
-Imports System.Xml.Linq
 Imports Xunit
 
 ' 008 UI Generator (on the SQL Server stand-in) and 007 Remote Policy Launcher (Trigger Policy on the

@@ -1,7 +1,5 @@
-Imports System.Diagnostics
 Imports System.IO
 Imports System.Net
-Imports System.Threading.Tasks
 Imports HostRunner
 Imports Xunit
 
