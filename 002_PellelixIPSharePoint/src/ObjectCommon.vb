@@ -392,7 +392,7 @@ Public Class ObjectCommon
                         filterValue = ReplaceXMLSpecialCharacters(filter.Value.AsString)
                         filterCamlExp = filterOperator & "<FieldRef Name='" & fld.Attributes("Name").Value & "' /><Value Type='" & fld.Attributes("Type").Value & "'>" & filterValue & "</Value>" & filterCloser
                         If filter.Relation = Relation.DoesNotStartWith AndAlso filterValue <> String.Empty Then
-                            filterValue = ReplaceXMLSpecialCharacters(Left(filter.Value.AsString, Len(filter.Value.AsString) - 1) & ChrW(AscW(Right(filter.Value.AsString, 1)) + 1))
+                            filterValue = ReplaceXMLSpecialCharacters(Left(filter.Value.AsString, Len(filter.Value.AsString) - 1) & ChrW(AscW(LCase(Right(filter.Value.AsString, 1))) + 1))
                             filterCamlExp = "<Or>" & filterCamlExp & "<Geq><FieldRef Name='" & fld.Attributes("Name").Value & "' /><Value Type='" & fld.Attributes("Type").Value & "'>" & filterValue & "</Value></Geq></Or>"
                         End If
                 End Select

@@ -68,6 +68,13 @@ Public Class DataManipulationTests
     End Sub
 
     <Fact>
+    Public Sub JoinFieldsJoinsFieldsLeftOutAsBlank()
+        Dim result = Run("Join Fields", "Join Delimiter=-", "Field01=a", "Field02=b", "Field05=e")
+        Assert.Equal("a-b---e", result("Joined String"))
+        Assert.Equal(5, result("Fields Used"))
+    End Sub
+
+    <Fact>
     Public Sub MatchPatternUsesTheManipulatedMatchNumber()
         Dim result = Run("Match Pattern", "Input String=abc123def456", "Pattern=\d+", "Return Match Number=<@Sum(1, 1)>")
         Assert.Equal("456", result("Match String"))

@@ -78,8 +78,8 @@ Public Class SharePointTests
     Public Sub GetListItemDoesNotStartWithExcludesThePrefix()
         Dim token As String = Guid.NewGuid().ToString("N")
         NewItem(token & "x keep", "Priority=1")
-        NewItem(token & "y drop", "Priority=1")
-        Dim result = Run("Get List Item", "Tasks", "filter:Title:Contains=" & token, "filter:Title:DoesNotStartWith=" & token & "y")
+        NewItem(token & "Z drop", "Priority=1")
+        Dim result = Run("Get List Item", "Tasks", "filter:Title:Contains=" & token, "filter:Title:DoesNotStartWith=" & token & "Z")
         Assert.Equal(New Object() {token & "x keep"}, result.All("Title").ToArray())
     End Sub
 
