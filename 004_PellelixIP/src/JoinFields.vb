@@ -137,7 +137,8 @@ Public Class JoinFields
         For intField As Integer = 1 To _highestFieldPopulated
             ' These are the manipulated values, while the highest field was found from the raw
             ' values. A field that becomes empty after manipulation is still included.
-            tempArrayList.Add(If(_properties.ContainsKey("Field" & intField.ToString.PadLeft(2, "0"c)), _properties.Item("Field" & intField.ToString.PadLeft(2, "0"c)), String.Empty))
+            Dim fieldName As String = "Field" & intField.ToString.PadLeft(2, "0"c)
+            tempArrayList.Add(If(_properties.ContainsKey(fieldName), _properties.Item(fieldName), String.Empty))
         Next
         log.EndMethod()
         Return tempArrayList
