@@ -96,17 +96,18 @@ Public Class DeleteDocument
                                 _properties("Deletion Criteria") & _
                                 "</Value></Eq></Where>"
             ' The row limit is 1, and only the EncodedAbsUrl attribute of the first returned
-            ' record is used as the file to delete.
-            _deleteUrl = _objCommon.SharePointDomain.GetListRecords(_objCommon.List, _
+            ' record is used as the file to delete. No record leaves nothing to delete.
+            Dim record As XmlNode = _objCommon.SharePointDomain.GetListRecords(_objCommon.List, _
                                                                     String.Empty, _
                                                                     query, _
-                                                                    1)(0).Attributes("ows_EncodedAbsUrl").Value
+                                                                    1)(0)
+            If record IsNot Nothing Then _deleteUrl = record.Attributes("ows_EncodedAbsUrl").Value
         Else
             _deleteUrl = _properties("Deletion Criteria")
         End If
         ' A False return publishes Documents Deleted = 0. Exceptions from the delete propagate out
         ' of Execute.
-        _deleteResult = _objCommon.SharePointDomain.DeleteFile(_deleteUrl)
+        If _deleteUrl <> String.Empty Then _deleteResult = _objCommon.SharePointDomain.DeleteFile(_deleteUrl)
         log.EndMethod()
     End Sub
 

@@ -383,7 +383,7 @@ Public Class ObjectCommon
                     ' dates written by GetCAMLBatchFromProperties.
                     Case "datetime"
                         ' A value that is not a date leaves filterCamlExp empty, so this filter
-                        ' adds nothing to the query.
+                        ' adds nothing to the query and is not counted.
                         If IsDate(filter.Value.AsString) Then
                             filterValue = ReplaceXMLSpecialCharacters(ConvertDateTimeStandardToSerialized(CDate(filter.Value.AsString)))
                             filterCamlExp = filterOperator & "<FieldRef Name='" & fld.Attributes("Name").Value & "' /><Value Type='DateTime' IncludeTimeValue='TRUE'>" & filterValue & "</Value>" & filterCloser
@@ -397,14 +397,15 @@ Public Class ObjectCommon
                         End If
                 End Select
                 result = result + filterCamlExp
+                If filterCamlExp = String.Empty Then filterCount = filterCount - 1
 
                 '-----
                 'Check if more than one filter
                 '-----
-                If filterCount > 1 Then
-                    ' Each filter from the second one on wraps everything built so far, so every
-                    ' And holds exactly two children. Three filters A, B, C give <And><And>A
-                    ' B</And>C</And>.
+                If filterCount > 1 AndAlso filterCamlExp <> String.Empty Then
+                    ' Each filter that adds to the query, from the second one on, wraps everything
+                    ' built so far, so every And holds exactly two children. Three filters A, B, C
+                    ' give <And><And>A B</And>C</And>.
                     result = "<And>" + result + "</And>"
                 End If
             Next

@@ -520,7 +520,7 @@ Public Class SharepointDomain
             ' response, is rewrapped by the catch below with the caller's url.
             If Regex.Matches(response, "<p>message=successfully removed documents\n" _
                     & "<p>removed_docs=\n<ul>\n<ul>\n" _
-                    & "<li>document_name=" & Replace(url64, _siteUrl, String.Empty)).Count > 0 Then
+                    & "<li>document_name=" & Regex.Escape(Replace(url64, _siteUrl, String.Empty))).Count > 0 Then
                 result = True
             Else
                 Throw New Exception("Error deleting file: " & url64 & vbCrLf & response)

@@ -101,8 +101,9 @@ Public Class UploadAttachment
 
         ' The URL joins SiteUrl, the list name, "/" and AddAttachment's result with no other
         ' separator, so SiteUrl must end with "/". Site "S/", list "Docs" and result "a.txt"
-        ' give "S/Docs/a.txt".
-        _attachment = _objCommon.SharePointDomain.SiteUrl & _Config.List & "/" & _objCommon.SharePointDomain.AddAttachment(_Config.List, _properties("ID"), strAttachmentFileName, _sourceFile.FullName)
+        ' give "S/Docs/a.txt". An empty result leaves _attachment empty.
+        Dim result As String = _objCommon.SharePointDomain.AddAttachment(_Config.List, _properties("ID"), strAttachmentFileName, _sourceFile.FullName)
+        If result <> String.Empty Then _attachment = _objCommon.SharePointDomain.SiteUrl & _Config.List & "/" & result
         log.EndMethod()
     End Sub
 

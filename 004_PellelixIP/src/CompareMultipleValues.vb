@@ -577,11 +577,15 @@ Public Class CompareMultipleValues
         Select Case compareType
             Case Pellelix.IP.Common.AdvancedDataManipulation.CompareTypeEnum.Number
                 ' For Number, only the six ordering and equality operators are accepted. A pattern
-                ' operator leaves bln False without logging a failure or throwing, so the set is
-                ' skipped even under Object Failure.
+                ' operator is a failure, as an invalid type is.
                 Select Case compareOperator
                     Case Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.Equals, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterOrEqual, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessOrEqual, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.NotEquals
                         bln = True
+                    Case Else
+                        log.WriteLog("Invalid value provided for Value" & strValueNum & " Compare Operator (value = " & CStr(compareOperator) & ")", IP.Common.IPLogging.LogLevelEnum.ExecutionFailure)
+                        If _exceptionOnErrors Then
+                            Throw New Exception("Invalid value provided for Value" & strValueNum & " Compare Operator (value = " & CStr(compareOperator) & ")")
+                        End If
                 End Select
             Case Pellelix.IP.Common.AdvancedDataManipulation.CompareTypeEnum.StringCaseInsensitive, Pellelix.IP.Common.AdvancedDataManipulation.CompareTypeEnum.StringCaseSensitive
                 ' Both string types accept all eight operators, including the pattern ones.

@@ -400,6 +400,8 @@ Public Class AdvancedDataManipulation
                                 log.WriteLog("(Index = " & i & "): End of argument qualifier ignored and added to argument text")
                                 currentArgument = currentArgument & data.Chars(i)
                             End If
+                        Else
+                            currentArgument = currentArgument & data.Chars(i)
                         End If
 
                     Else

@@ -101,10 +101,9 @@ Public Class Form1
 
 
         LinkLabel.Text = "Working..."
-        targetUri = New Uri(URLToLaunch)
-        request = System.Net.WebRequest.Create(targetUri)
-
         Try
+            targetUri = New Uri(URLToLaunch)
+            request = System.Net.WebRequest.Create(targetUri)
             response = request.GetResponse()
             resStream = New System.IO.StreamReader(response.GetResponseStream())
             resText = ""

@@ -39,10 +39,10 @@ namespace MultiServerWMIQuery
 
                         mo.InvokeMethod("GetOwner", (object[])result);
 
-                        // These locals are declared outside the loop, so a process with no
-                        // CreationDate or WorkingSetSize carries the previous process's value; the
-                        // first one then leaves an empty field that ProcessInfoAdapter fails to
-                        // parse.
+                        // A process with no CreationDate or WorkingSetSize reports
+                        // DateTime.MinValue and 0, not the previous process's values.
+                        createDTime = DateTime.MinValue.ToString();
+                        memory = "0";
                         pid = mo["ProcessId"].ToString();
                         processOwner = result[1] + "\\" + result[0];
 

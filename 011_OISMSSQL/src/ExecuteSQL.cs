@@ -140,6 +140,13 @@ namespace OISMSSQL
             {
                 throw;
             }
+            finally
+            {
+                if (sqlConn != null)
+                {
+                    sqlConn.Close();
+                }
+            }
         }
 
         public string ExecuteSQLScript(string sqlScriptText, string sqlServer, string sqlDB, bool sqlTrustedConnection, string sqlUserID, string sqlPassword)
@@ -182,6 +189,13 @@ namespace OISMSSQL
             catch
             {
                 throw;
+            }
+            finally
+            {
+                if (sqlConn != null)
+                {
+                    sqlConn.Close();
+                }
             }
         }
 

@@ -74,8 +74,7 @@ public class OISBlankLineSearchandDestroyText
 
 			numFileNameLength = blsadFileInfo.Name.Length;
 
-			// Drops the last four characters of the name, e.g. "log.txt" gives "log"; a name
-			// shorter than four characters throws.
+			// Drops the ".tmp" that MoveTo added, e.g. "log.txt.tmp" gives "log.txt", the file used.
 			textFileName = blsadFileInfo.Name.Remove((numFileNameLength-4),4);
 
 			textFilePathName = blsadFileInfo.DirectoryName + "\\" + textFileName;

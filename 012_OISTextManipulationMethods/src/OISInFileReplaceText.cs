@@ -67,6 +67,8 @@ public class OISInFileReplaceText
 		StreamReader tempFileSR = new StreamReader(temptextfilenamepath);
 		StreamWriter tempFileSW = new StreamWriter(textfilenamepath);
 
+		try
+		{
 		if (isregex)
 		{
 			while ((lineText = tempFileSR.ReadLine()) != null )
@@ -91,6 +93,16 @@ public class OISInFileReplaceText
 		}
 
 		}
+		}
+		catch
+		{
+			// A failed replace, such as an invalid pattern, puts the original file back.
+			tempFileSR.Close();
+			tempFileSW.Close();
+			File.Delete(textfilenamepath);
+			File.Move(temptextfilenamepath, textfilenamepath);
+			throw;
+		}
 
 		tempFileSR.Close();
 		tempFileSW.Close();
@@ -100,8 +112,7 @@ public class OISInFileReplaceText
 
 			numFileNameLength = inFileInfo.Name.Length;
 
-			// Drops the last four characters of the name, e.g. "conf.ini" gives "conf"; a name
-			// shorter than four characters throws.
+			// Drops the ".tmp" that MoveTo added, e.g. "conf.ini.tmp" gives "conf.ini", the file used.
 			textFileName = inFileInfo.Name.Remove((numFileNameLength-4),4);
 
 			textFilePathName = inFileInfo.DirectoryName + "\\" + textFileName;

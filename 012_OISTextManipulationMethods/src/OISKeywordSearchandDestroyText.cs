@@ -157,8 +157,7 @@ public class OISKeywordSearchandDestroyText
 
 			numFileNameLength = ksadFileInfo.Name.Length;
 
-			// Drops the last four characters of the name, e.g. "data.txt" gives "data"; a name
-			// shorter than four characters throws.
+			// Drops the ".tmp" that MoveTo added, e.g. "data.txt.tmp" gives "data.txt", the file used.
 			textFileName = ksadFileInfo.Name.Remove((numFileNameLength-4),4);
 
 			textFilePathName = ksadFileInfo.DirectoryName + "\\" + textFileName;

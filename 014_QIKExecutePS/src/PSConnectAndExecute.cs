@@ -53,34 +53,39 @@ namespace QIK.ExecutePS
             // runs if the host or credentials are refused.
             RunspaceConnect(authMethod, new Uri(uri), psSchema, psCred, ref psRunspace, connTimeout, scriptTimeout);
 
-            // Create powershell object to add additional Script logic
-            using (PowerShell ps = PowerShell.Create())
+            try
             {
-                // Assign our persistent runspace to it
-                ps.Runspace = psRunspace;
-
-                ps.AddScript(script);
-
-                // Invoke blocks until the script ends or the operation timeout passes; each
-                // returned object becomes one output line.
-                foreach (PSObject result in ps.Invoke())
+                // Create powershell object to add additional Script logic
+                using (PowerShell ps = PowerShell.Create())
                 {
-                    if (result != null)
+                    // Assign our persistent runspace to it
+                    ps.Runspace = psRunspace;
+
+                    ps.AddScript(script);
+
+                    // Invoke blocks until the script ends or the operation timeout passes; each
+                    // returned object becomes one output line.
+                    foreach (PSObject result in ps.Invoke())
                     {
-                        strOut = result.ToString();
+                        if (result != null)
+                        {
+                            strOut = result.ToString();
+                        }
+                        else
+                        {
+                            // A null result still adds an empty line, so the line count matches the
+                            // number of objects returned.
+                            strOut = "";
+                        }
+                        output.Add(strOut);
                     }
-                    else
-                    {
-                        // A null result still adds an empty line, so the line count matches the
-                        // number of objects returned.
-                        strOut = "";
-                    }
-                    output.Add(strOut);
                 }
             }
-
-            // Not reached if Invoke throws, so in that case the runspace is left open.
-            psRunspace.Close();
+            finally
+            {
+                // Closed also when Invoke throws or times out.
+                psRunspace.Close();
+            }
             return output;
         }
 

@@ -274,17 +274,17 @@ namespace RecycleBinPellelix
         }
 
         /// <summary>
-        /// If the dialog is cancelled, SelectedPath is empty and the log folder box is cleared.
+        /// If the dialog is cancelled, the log folder box keeps its path.
         /// </summary>
         private void btDirBrowser_Click(object sender, RoutedEventArgs e)
         {
             try
             {
                 var dialog = new System.Windows.Forms.FolderBrowserDialog();
-                dialog.ShowDialog();
+                var chosen = dialog.ShowDialog();
 
                 var configFile = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None);
-                tbPathLog.Text = dialog.SelectedPath;
+                if (chosen == System.Windows.Forms.DialogResult.OK) tbPathLog.Text = dialog.SelectedPath;
             }
             catch (Exception ex)
             {
@@ -566,13 +566,21 @@ namespace RecycleBinPellelix
         /// <summary>
         /// Fin runs on a worker thread when the command completes. The timer is a DispatcherTimer
         /// owned by the UI thread, and every control update goes through the dispatcher.
-        /// EndExecuteNonQuery is never called, so a failure inside the procedure is not raised
-        /// here, and "Success" is shown either way.
+        /// A failure inside the procedure is shown instead of "Success".
         /// </summary>
         void Fin(IAsyncResult ar)
         {
             timer.Stop();
             timer.Tick -= new EventHandler(timer_Tick);
+            string message = "Success";
+            try
+            {
+                cmd.EndExecuteNonQuery(ar);
+            }
+            catch (Exception e)
+            {
+                message = "Error : " + e.Message;
+            }
             // Cleanup of cmd and conn2 runs on the UI thread after the work is done, so
             // ExecuteProc's catch blocks and this block never dispose the same objects
             // concurrently.
@@ -603,7 +611,7 @@ namespace RecycleBinPellelix
                 // entries and never clears.
                 lbDeletedPolicies.Items.Clear();
                 RefreshPolicies();
-                System.Windows.Forms.MessageBox.Show("Success");
+                System.Windows.Forms.MessageBox.Show(message);
             }));
         }
 

@@ -152,7 +152,7 @@ namespace StandardOISLogging
 				string ois_Custom_Field_04 = request.Inputs["Custom Field 04"].AsString();
 
 				// Directory where Standard OIS Log will be Created:
-				standardOISLogDirectory = request.Inputs["Standard OIS Logging Output File Path"].AsString();
+				if (fileSystemOutputEnabled) standardOISLogDirectory = request.Inputs["Standard OIS Logging Output File Path"].AsString();
 				
 				// ADD SQL Parameters:
 				sqlParameters.Add(ois_OISLoggingID);
@@ -191,10 +191,8 @@ namespace StandardOISLogging
 						// The file name is built from the third field of the returned row (the
 						// start time) and the first (the OISLoggingID), the same rule
 						// OISLogInfoAdapter uses for Log_File_Name, so the published name matches
-						// the file written. The "hh" pattern is a 12-hour clock with no AM/PM
-						// marker, so 09:30 and 21:30 on one day give the same timestamp and only
-						// the ID keeps the names apart.
-						string completeLogFileName = "PSLogs." + (DateTime.Parse(oisLogValues[2])).ToString("yyyyMMddhhmmss") + "." + oisLogValues[0] + ".log";
+						// the file written. "HH" is a 24-hour clock, so 09:30 and 21:30 differ.
+						string completeLogFileName = "PSLogs." + (DateTime.Parse(oisLogValues[2])).ToString("yyyyMMddHHmmss") + "." + oisLogValues[0] + ".log";
 						string completeLogFilePath = standardOISLogDirectory + @"\" + completeLogFileName;
 						
 						// Specify File to Write To:

@@ -151,7 +151,7 @@ namespace StandardOISLogging
                 }
 
                 //Set Ouput File
-                standardOISLogDirectory = request.Inputs["Standard OIS Logging Output File Path"].AsString();
+                if (fileSystemOutputEnabled) standardOISLogDirectory = request.Inputs["Standard OIS Logging Output File Path"].AsString();
 
                 //Append Paramters for SQL Query
                 sqlParameters.Add(createdOISLoggingID);
@@ -183,9 +183,8 @@ namespace StandardOISLogging
                         string[] logs = sqlResultsSplit.Split(';');
 
                         // The file name uses the row's date and its field 0, for example
-                        // "PSLogs.20240105031500.42.log"; hh is a 12-hour clock, so 3 AM and 3 PM
-                        // give the same name.
-                        String logFileName = "PSLogs." + DateTime.Parse(logs[2]).ToString("yyyyMMddhhmmss") + "." + logs[0] + ".log";
+                        // "PSLogs.20240105151500.42.log"; HH is a 24-hour clock.
+                        String logFileName = "PSLogs." + DateTime.Parse(logs[2]).ToString("yyyyMMddHHmmss") + "." + logs[0] + ".log";
                         String logFilePath = standardOISLogDirectory + "\\" + logFileName;
 
                         FileInfo standardOISLogFile = new FileInfo(logFilePath);

@@ -108,7 +108,7 @@ namespace StandardOISLogging
                 List<string> oisLogData = new List<string>();
                 List<string> oisLogInput = new List<string>();
 
-                standardOISLogDirectory = request.Inputs["Standard OIS Logging Output File Directory"].AsString();
+                if (fileSystemOutputEnabled) standardOISLogDirectory = request.Inputs["Standard OIS Logging Output File Directory"].AsString();
 
                 // Eleven positional values, in the order StartLog and SuccessLog use: ID, status,
                 // stage, policy name, job ID, four custom fields, then two "0" values. Here the ID
@@ -159,10 +159,10 @@ namespace StandardOISLogging
                         // field 2, throws and is rethrown.
                         string[] splitOISLog = oisLog.Split(';');
 
-                        // "hh" gives a 12-hour hour with no AM/PM marker. A timestamp at 15:07:09
-                        // ends in 030709, giving PSLogs.yyyyMMdd030709.<field 0>.log.
+                        // "HH" gives a 24-hour hour. A timestamp at 15:07:09 ends in 150709,
+                        // giving PSLogs.yyyyMMdd150709.<field 0>.log.
                         fileName = "PSLogs."
-                            + DateTime.Parse(splitOISLog[2]).ToString("yyyyMMddhhmmss")
+                            + DateTime.Parse(splitOISLog[2]).ToString("yyyyMMddHHmmss")
                             + "."
                             + splitOISLog[0] +
                             ".log";

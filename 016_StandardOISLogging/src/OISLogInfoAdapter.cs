@@ -73,9 +73,8 @@ namespace StandardOISLogging
 			customField_03 = resArray[11];
 			customField_04 = resArray[12];
 			// Must stay the same as the file name built in the Warning and End objects, so the
-			// name published here matches the file that was written; "hh" gives a 12-hour clock
-			// without an AM/PM marker.
-			logFileName = "PSLogs." + (DateTime.Parse(resArray[2])).ToString("yyyyMMddhhmmss") + "." + resArray[0] + ".log";
+			// name published here matches the file that was written; "HH" gives a 24-hour clock.
+			logFileName = "PSLogs." + (DateTime.Parse(resArray[2])).ToString("yyyyMMddHHmmss") + "." + resArray[0] + ".log";
 			logFileDirectory = resArray[13];
 		}
 

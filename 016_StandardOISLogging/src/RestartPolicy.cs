@@ -94,7 +94,7 @@ namespace StandardOISLogging
                 List<string> sqlParameters = new List<String>();
 
                 //Set Ouput File
-                standardOISLogDirectory = request.Inputs["Standard OIS Logging Output File Path"].AsString();
+                if (fileSystemOutputEnabled) standardOISLogDirectory = request.Inputs["Standard OIS Logging Output File Path"].AsString();
 
                 //Append Paramters for SQL Query
                 sqlParameters.Add("0");
@@ -132,7 +132,7 @@ namespace StandardOISLogging
                     {
                         string[] logs = sqlResultsSplit.Split(';');
 
-                        logFileName = "PSLogs." + DateTime.Parse(logs[2]).ToString("yyyyMMddhhmmss") + "." + logs[0] + ".log";
+                        logFileName = "PSLogs." + DateTime.Parse(logs[2]).ToString("yyyyMMddHHmmss") + "." + logs[0] + ".log";
                         logFilePath = standardOISLogDirectory + "\\" + logFileName;
 
                         FileInfo standardOISLogFile = new FileInfo(logFilePath);

@@ -133,7 +133,7 @@ namespace StandardOISLogging
                 List<string> oisLogData = new List<string>();
                 List<string> oisLogInput = new List<string>();
 
-                standardOISLogDirectory = request.Inputs["Standard OIS Logging Output File Path"].AsString();
+                if (fileSystemOutputEnabled) standardOISLogDirectory = request.Inputs["Standard OIS Logging Output File Path"].AsString();
                 
                 String policyName =request.Inputs["Policy Name"].AsString();
                 String stage = request.Inputs["Stage"].AsString();
@@ -182,10 +182,9 @@ namespace StandardOISLogging
                         // DateTime.Parse; otherwise the exception is rethrown.
                         string[] splitOISLog = oisLog.Split(';');
 
-                        // "hh" is a 12-hour hour, so 15:07:09 and 03:07:09 both give 030709 in the
-                        // name.
+                        // "HH" is a 24-hour hour, so 15:07:09 gives 150709 in the name.
                         String fileName = "PSLogs."
-                            + DateTime.Parse(splitOISLog[2]).ToString("yyyyMMddhhmmss")
+                            + DateTime.Parse(splitOISLog[2]).ToString("yyyyMMddHHmmss")
                             + "."
                             + splitOISLog[0] +
                             ".log";

@@ -136,7 +136,7 @@ namespace StandardOISLogging
                 List<string> oisLogData = new List<string>();
                 List<string> oisLogInput = new List<string>();
 
-                standardOISLogDirectory = request.Inputs["Standard OIS Logging Output File Path"].AsString();
+                if (fileSystemOutputEnabled) standardOISLogDirectory = request.Inputs["Standard OIS Logging Output File Path"].AsString();
                 
                 String oisLoggingID = request.Inputs["OISLoggingID"].AsString();
                 String policyName =request.Inputs["Policy Name"].AsString();
@@ -187,9 +187,9 @@ namespace StandardOISLogging
                         // otherwise the exception is rethrown.
                         string[] splitOISLog = oisLog.Split(';');
 
-                        // With "hh", a time of 15:07:09 becomes 030709, the same as 03:07:09.
+                        // With "HH", a time of 15:07:09 becomes 150709.
                         String fileName = "PSLogs."
-                            + DateTime.Parse(splitOISLog[2]).ToString("yyyyMMddhhmmss")
+                            + DateTime.Parse(splitOISLog[2]).ToString("yyyyMMddHHmmss")
                             + "."
                             + splitOISLog[0] +
                             ".log";

@@ -158,7 +158,7 @@ namespace StandardOISLogging
 				bool isPolicyRestart = request.Inputs["Policy Requires Restart"].AsBoolean();
 
 				// Directory where Standard OIS Log will be Created:
-				standardOISLogDirectory = request.Inputs["Standard OIS Logging Output File Path"].AsString();
+				if (fileSystemOutputEnabled) standardOISLogDirectory = request.Inputs["Standard OIS Logging Output File Path"].AsString();
 				
 				// ADD SQL Parameters:
 				sqlParameters.Add(ois_OISLoggingID);
@@ -207,10 +207,8 @@ namespace StandardOISLogging
 						string[] oisLogValues = completeData.Split(';');
 						
 						// Uses the start time (third field) and the ID (first field), the same
-						// rule the adapter uses for Log_File_Name. "hh" is a 12-hour clock with no
-						// AM/PM marker, so morning and evening times on one day can collide apart
-						// from the ID.
-						string completeLogFileName = "PSLogs." + (DateTime.Parse(oisLogValues[2])).ToString("yyyyMMddhhmmss") + "." + oisLogValues[0] + ".log";
+						// rule the adapter uses for Log_File_Name. "HH" is a 24-hour clock.
+						string completeLogFileName = "PSLogs." + (DateTime.Parse(oisLogValues[2])).ToString("yyyyMMddHHmmss") + "." + oisLogValues[0] + ".log";
 						string completeLogFilePath = standardOISLogDirectory + @"\" + completeLogFileName;
 						
 						// Specify File to Write To:

@@ -18,10 +18,9 @@ namespace StandardOISLogging
                 string oisLogID = "";
                 DateTime dt;
                 string status = "", stage = "", policyName = "", jobID = "", customField01 = "", customField02 = "", customField03 = "", customField04 = "";
-                StreamWriter sw = File.AppendText(standardOISLogFile.FullName);
 
-                // An empty row writes nothing, and the file opened above stays open because Close
-                // is reached only in this branch.
+                // An empty row writes nothing. The file is opened only once the row has parsed,
+                // so a row that fails to parse leaves no file open.
                 if (logData.Length > 0)
                 {
                     // The row needs at least 13 fields; indexes 1, 2 and 4 are not written here,
@@ -39,6 +38,7 @@ namespace StandardOISLogging
                     customField04 = logs[12];
 
                     //Create singular line for writing
+                    StreamWriter sw = File.AppendText(standardOISLogFile.FullName);
                     sw.WriteLine(dt.ToString() + "  Status:" + status + "  Stage:" + stage + "  Policy Name:" + policyName + "  JobID:" + jobID + "  OISLoggingID:" + oisLogID + "  " + customField01 + "  " + customField02 + "  " + customField03 + "  " + customField04);
 
                     sw.Close();

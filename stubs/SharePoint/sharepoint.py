@@ -70,6 +70,8 @@ def matches(lst, node, item):
     """Applies one CAML Where element to an item."""
     op = local(node.tag)
     if op in ("And", "Or"):
+        if len(node) != 2:
+            raise Fault("Cannot complete this action. %s takes two conditions." % op)
         results = [matches(lst, c, item) for c in node]
         return all(results) if op == "And" else any(results)
     name = child(node, "FieldRef").get("Name")

@@ -31,6 +31,12 @@ namespace CSharp.Tests
         }
     }
 
+    [PellelixObject("Print Path")]
+    public class PrintPath : RunProgramBase
+    {
+        public PrintPath() : base("/usr/bin/printenv", "PATH") { AddParameter("PATH").AsEnvironmentVariable(); }
+    }
+
     [PellelixObject("Remote Echo")]
     public class RemoteEcho : RunSshCommandBase
     {
@@ -79,6 +85,12 @@ namespace CSharp.Tests
             var result = Run("Count Words", "Text=one two three");
             Assert.Equal("3", result["Words"]);
             Assert.Equal("False", result["Failed"]);
+        }
+
+        [Fact]
+        public void EnvironmentVariableReplacesAnInheritedOne()
+        {
+            Assert.Equal("/opt/tools", ((string)Run("Print Path", "PATH=/opt/tools")["Standard Output"]).Trim());
         }
 
         [Fact]

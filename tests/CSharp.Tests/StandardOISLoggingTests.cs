@@ -89,7 +89,7 @@ namespace CSharp.Tests
         }
 
         [Fact]
-        public void SecondRowDoesNotFailTheStart()
+        public void SecondRowDoesNotFailTheStartOrTheWarning()
         {
             using (var connection = new SqlConnection("Server=127.0.0.1;Database=Pellelix;Integrated Security=SSPI"))
             {
@@ -98,12 +98,18 @@ namespace CSharp.Tests
                 connection.ChangeDatabase("PellelixTwoRows");
                 new SqlCommand("CREATE OR REPLACE PROCEDURE sp_STANDARD_OIS_LOGGING_Insert(Status VARCHAR(50), Stage VARCHAR(50), PolicyName VARCHAR(200), JobID VARCHAR(400), CustomField01 VARCHAR(400), CustomField02 VARCHAR(400), CustomField03 VARCHAR(400), CustomField04 VARCHAR(400)) "
                     + "SELECT CONCAT_WS(';', n, 0, '2024-01-05 10:00:00', '2024-01-05 10:00:00', '', Status, Stage, PolicyName, '', '', '', '', '') FROM (SELECT 901 AS n UNION SELECT 902) t ORDER BY n", connection).ExecuteNonQuery();
+                new SqlCommand("CREATE OR REPLACE PROCEDURE sp_STANDARD_OIS_LOGGING_Update(OISLoggingID INT, Status VARCHAR(50), Stage VARCHAR(50), PolicyName VARCHAR(200), JobID VARCHAR(400), CustomField01 VARCHAR(400), CustomField02 VARCHAR(400), CustomField03 VARCHAR(400), CustomField04 VARCHAR(400), RequiresRestart BOOLEAN, `End` BOOLEAN) "
+                    + "SELECT CONCAT_WS(';', n, RequiresRestart, '2024-01-05 10:00:00', '2024-01-05 11:00:00', '', Status, 'Begin', 'Nightly', '', '', '', '', '') FROM (SELECT 901 AS n UNION SELECT 902) t ORDER BY n", connection).ExecuteNonQuery();
             }
             var result = Host.Invoke(typeof(StartLog).Assembly, "Start", "SQL Server Name=127.0.0.1", "SQL Server Database=PellelixTwoRows",
                 "Standard OIS Logging Output File Path=" + folder, "Policy Name=Nightly", "Stage=Begin");
             Assert.Equal(2, result.Rows.Count);
             Assert.Equal(folder + @"\PSLogs.20240105100000.902.log", result["Standard OIS Logging Output File Path"]);
             Assert.Contains("OISLoggingID:901", Log("901"));
+            var warning = Host.Invoke(typeof(StartLog).Assembly, "Warning", "SQL Server Name=127.0.0.1", "SQL Server Database=PellelixTwoRows",
+                "Standard OIS Logging Output File Path=" + folder, "OISLoggingID=901", "Policy Requires Restart=true");
+            Assert.Equal(2, warning.Rows.Count);
+            Assert.Contains("Status:2 - Warning", Log("902"));
         }
     }
 }

@@ -37,6 +37,8 @@ namespace CSharp.Tests
             string path = File("one 12\ntwo 3\n");
             Run("In File Replace Text", "Text File Name and Path=" + path, @"Find Text=\d", "Replace Text=#", "RegEx Replace=true");
             Assert.Equal("one ##\ntwo #\n", System.IO.File.ReadAllText(path).Replace("\r", ""));
+            Assert.ThrowsAny<System.Exception>(() => Run("In File Replace Text", "Text File Name and Path=" + path, "Find Text=(", "Replace Text=#", "RegEx Replace=true"));
+            Assert.Equal("one ##\ntwo #\n", System.IO.File.ReadAllText(path).Replace("\r", ""));
         }
 
         [Fact]

@@ -18,6 +18,7 @@ Public Class DataManipulationTests
         Dim result = Run("Replace Text", "Input String=hello world", "Pattern=world", "Replacement Text=<@Upper(there)>")
         Assert.Equal("hello THERE", result("Output String"))
         Assert.Equal("Success", result("Replace Result"))
+        Assert.Equal("hello IT'S", Run("Replace Text", "Input String=hello world", "Pattern=world", "Replacement Text=<@Upper('it's')>")("Output String"))
     End Sub
 
     <Fact>

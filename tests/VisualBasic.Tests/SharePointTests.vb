@@ -65,6 +65,15 @@ Public Class SharePointTests
     End Sub
 
     <Fact>
+    Public Sub GetListItemLeavesOutADateFilterWithoutADate()
+        Dim token As String = Guid.NewGuid().ToString("N")
+        NewItem(token & " late", "DueDate=2026-03-01")
+        NewItem(token & " early", "DueDate=2025-01-01")
+        Dim result = Run("Get List Item", "Tasks", "filter:Title:StartsWith=" & token, "filter:DueDate:GreaterThan=2026-01-01", "filter:DueDate:Equal=soon")
+        Assert.Equal(New Object() {token & " late"}, result.All("Title").ToArray())
+    End Sub
+
+    <Fact>
     Public Sub GetListItemTakesCustomCamlAndAView()
         Dim token As String = Guid.NewGuid().ToString("N")
         NewItem(token, "Status=Closed")
@@ -163,6 +172,7 @@ Public Class SharePointTests
         Assert.Equal(1, Run("Delete Document", "Documents", "Delete Based On=Document Url", "Deletion Criteria=" & CStr(byUrl("Document Url")))("Documents Deleted"))
         Assert.Equal("missing", Fetch(CStr(byId("Document Url"))))
         Assert.Equal("missing", Fetch(CStr(byUrl("Document Url"))))
+        Assert.Equal(0, Run("Delete Document", "Documents", "Delete Based On=ID", "Deletion Criteria=999999")("Documents Deleted"))
     End Sub
 
 End Class

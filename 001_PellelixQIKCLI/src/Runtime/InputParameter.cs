@@ -107,8 +107,7 @@ namespace Pellelix.QIK.CLI.Runtime
         /// <summary>
         /// In execution mode, quoted tokens '$(Name)' are replaced first with a quote-escaped
         /// value; remaining bare $(Name) tokens then get the raw value. Published mode never
-        /// escapes. The name goes into the regex unescaped, so names with regex characters change
-        /// the match.
+        /// escapes.
         /// </summary>
         public string UpdateArguments(string text, ArgumentsUsageMode mode)
         {
@@ -117,9 +116,9 @@ namespace Pellelix.QIK.CLI.Runtime
             if (execution)
             {
                 string quoted = QuoteLiteral(value);
-                text = Regex.Replace(text, string.Format(@"'\$\({0}\)'", _name), match => "'" + quoted + "'");
+                text = Regex.Replace(text, string.Format(@"'\$\({0}\)'", Regex.Escape(_name)), match => "'" + quoted + "'");
             }
-            return Regex.Replace(text, string.Format(@"\$\({0}\)", _name), match => value);
+            return Regex.Replace(text, string.Format(@"\$\({0}\)", Regex.Escape(_name)), match => value);
         }
 
         private static string QuoteLiteral(string value)

@@ -105,7 +105,7 @@ namespace Pellelix.QIK.CLI.Runtime
         private void UpdateEnvironmentVariables()
         {
             foreach (var variable in _inputs.EnvironmentVariables)
-                _startInfo.EnvironmentVariables.Add(variable.Name, variable.RuntimeValue);
+                _startInfo.EnvironmentVariables[variable.Name] = variable.RuntimeValue;
         }
 
         private void PublishResults(IPellelixResponse response)
