@@ -623,7 +623,7 @@ Public Class SharepointDomain
         ' null, since the count is read from the query result.
         Dim list As XmlNodeList = Me.RunXPathQuery(xmlNode, "//" & SP_NAMESPACE & ":Default")
         If list.Count > 0 Then
-            result = list(0).InnerText.ToString
+            result = list(0).InnerText
         End If
         log.WriteLog("Result = " & result)
         log.EndMethod()
@@ -640,16 +640,6 @@ Public Class SharepointDomain
         If Not IsNothing(xmlNode) Then
             log.WriteLog("Node XML = " & xmlNode.OuterXml)
             log.WriteLog("XPath Query = " & query)
-            Dim sp_ns As String = SP_NAMESPACE
-            Dim sp_nss As String = NS_SP
-            Dim z_ns As String = Z_NAMESPACE
-            Dim z_nss As String = NS_Z
-            Dim rs_ns As String = RS_NAMESPACE
-            Dim rs_nss As String = NS_RS
-            Dim wp_ns As String = WP_NAMESPACE
-            Dim wp_nss As String = NS_WP
-            Dim ds_ns As String = DS_NAMESPACE
-            Dim ds_nss As String = NS_DS
             Dim document As New XmlDocument
             ' The node is copied through its OuterXml into a new document, so "//" in a query
             ' searches only inside the given node, not the whole document it came from. The
@@ -661,11 +651,11 @@ Public Class SharepointDomain
             ' than "//Field".
             Dim nsmgr As New XmlNamespaceManager(document.NameTable)
             With nsmgr
-                .AddNamespace(sp_ns, sp_nss)
-                .AddNamespace(z_ns, z_nss)
-                .AddNamespace(rs_ns, rs_nss)
-                .AddNamespace(wp_ns, wp_nss)
-                .AddNamespace(ds_ns, ds_nss)
+                .AddNamespace(SP_NAMESPACE, NS_SP)
+                .AddNamespace(Z_NAMESPACE, NS_Z)
+                .AddNamespace(RS_NAMESPACE, NS_RS)
+                .AddNamespace(WP_NAMESPACE, NS_WP)
+                .AddNamespace(DS_NAMESPACE, NS_DS)
             End With
             result = document.SelectNodes(query, nsmgr)
             For Each node As XmlNode In result
