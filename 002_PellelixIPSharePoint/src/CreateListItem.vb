@@ -41,8 +41,7 @@ Partial Public Class CreateListItem
     <PellelixConfiguration()> _
     Public Property Config() As SharePointConfiguration
         Get
-            Dim sb As SharePointConfiguration = _Config
-            Return sb
+            Return _Config
         End Get
         Set(ByVal value As SharePointConfiguration)
             _Config = value

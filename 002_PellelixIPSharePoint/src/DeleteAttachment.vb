@@ -34,8 +34,7 @@ Public Class DeleteAttachment
     <PellelixConfiguration()> _
     Public Property Config() As SharePointConfiguration
         Get
-            Dim sb As SharePointConfiguration = _Config
-            Return sb
+            Return _Config
         End Get
         Set(ByVal value As SharePointConfiguration)
             _Config = value

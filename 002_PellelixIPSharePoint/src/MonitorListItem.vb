@@ -48,8 +48,7 @@ Public Class MonitorListItem
     <PellelixConfigurationAttribute()> _
     Public Property Config() As SharePointConfiguration
         Get
-            Dim _ConfigTemp As SharePointConfiguration = Me._Config
-            Return _ConfigTemp
+            Return Me._Config
         End Get
         Set(ByVal Config As SharePointConfiguration)
             Me._Config = Config
