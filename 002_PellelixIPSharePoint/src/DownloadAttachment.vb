@@ -214,9 +214,8 @@ Public Class DownloadAttachment
                 log.WriteLog("     Attachment Relative File Path: " & relFilePath)
                 _response.Publish("Attachment Relative File Path", relFilePath)
 
-                Dim attUrl As Object = _attachment
-                log.WriteLog("     Attachment Url: " & attUrl)
-                _response.Publish("Attachment Url", attUrl)
+                log.WriteLog("     Attachment Url: " & _attachment)
+                _response.Publish("Attachment Url", _attachment)
 
                 ' Destination outputs come from _destFile, so under Create Unique they show the
                 ' unique path rather than the input path.

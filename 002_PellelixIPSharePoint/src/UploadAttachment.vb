@@ -149,29 +149,28 @@ Public Class UploadAttachment
 
             log.WriteLog("Publishing Output for Attachment: " & _attachment)
             'Attachment File Name
-            Dim strTempValue As String = _objCommon.GetFilenameFromUrl(_attachment)
-            log.WriteLog("     Attachment File Name: " & strTempValue)
-            _response.Publish("Attachment File Name", strTempValue)
+            Dim urlPart As String = _objCommon.GetFilenameFromUrl(_attachment)
+            log.WriteLog("     Attachment File Name: " & urlPart)
+            _response.Publish("Attachment File Name", urlPart)
 
             'Attachment Folder Url
-            strTempValue = _objCommon.GetFolderUrlFromUrl(_attachment)
-            log.WriteLog("     Attachment Folder Url: " & strTempValue)
-            _response.Publish("Attachment Folder Url", strTempValue)
+            urlPart = _objCommon.GetFolderUrlFromUrl(_attachment)
+            log.WriteLog("     Attachment Folder Url: " & urlPart)
+            _response.Publish("Attachment Folder Url", urlPart)
 
             'Attachment Relative Folder
-            Dim strTempValue2 As String = _objCommon.GetRelativeFolderFromUrl(strTempValue)
-            log.WriteLog("     Attachment Relative Folder: " & strTempValue2)
-            _response.Publish("Attachment Relative Folder", strTempValue2)
+            Dim relativeFolder As String = _objCommon.GetRelativeFolderFromUrl(urlPart)
+            log.WriteLog("     Attachment Relative Folder: " & relativeFolder)
+            _response.Publish("Attachment Relative Folder", relativeFolder)
 
             'Attachment Relative File Path
-            strTempValue = _objCommon.GetRelativeFilePathFromUrl(_attachment)
-            log.WriteLog("     Attachment Relative File Path: " & strTempValue)
-            _response.Publish("Attachment Relative File Path", strTempValue)
+            urlPart = _objCommon.GetRelativeFilePathFromUrl(_attachment)
+            log.WriteLog("     Attachment Relative File Path: " & urlPart)
+            _response.Publish("Attachment Relative File Path", urlPart)
 
             'Attachment Url
-            Dim objTempValue As Object = _attachment
-            log.WriteLog("     Attachment Url: " & objTempValue)
-            _response.Publish("Attachment Url", objTempValue)
+            log.WriteLog("     Attachment Url: " & _attachment)
+            _response.Publish("Attachment Url", _attachment)
 
             ' Source File
             log.WriteLog("     Source File Name: " & _sourceFile.Name)
