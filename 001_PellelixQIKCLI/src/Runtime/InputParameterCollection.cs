@@ -9,10 +9,10 @@ namespace Pellelix.QIK.CLI.Runtime
     /// </summary>
     public class InputParameterCollection : Collection<InputParameter>
     {
-        public void Declare(IPellelixDesigner subsriber)
+        public void Declare(IPellelixDesigner designer)
         {
             foreach (InputParameter parameter in Items)
-                parameter.Declare(subsriber);
+                parameter.Declare(designer);
         }
 
         public void RetrieveValues(IPellelixRequest request)
