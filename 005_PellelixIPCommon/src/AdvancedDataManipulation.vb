@@ -216,7 +216,7 @@ Public Class AdvancedDataManipulation
             log.WriteLog("String " & (i + 1).ToString() & " = " & strings.Item(i).ToString())
             result.Append(strings.Item(i).ToString())
             If i <> strings.Count - 1 Then
-                result.Append(delimiter.ToString())
+                result.Append(delimiter)
             End If
         Next
 
@@ -259,13 +259,13 @@ Public Class AdvancedDataManipulation
 
     Private Function EvaluateFormulaReplaceOperators(ByVal formula As String) As String
         log.StartMethod("EvaluateFormulaReplaceOperators")
-        log.WriteLog("Initial Formula = " & formula.ToString())
+        log.WriteLog("Initial Formula = " & formula)
 
         ' The words are replaced case-sensitively and wherever they occur in the text; lower-case
         ' "or" and "and" stay as written.
         Dim result As String = formula.Replace("OR", "+")
         result = result.Replace("AND", "*")
-        log.WriteLog("Updated Formula = " & result.ToString())
+        log.WriteLog("Updated Formula = " & result)
         log.EndMethod()
         Return result
     End Function
@@ -495,7 +495,7 @@ Public Class AdvancedDataManipulation
         ' conditional before the final ")>" rejects any end point while a push is still open, so
         ' an inner call's ")>" cannot end the outer match.
         Dim searchPattern As String = "\<\@.+?\((?>\.*?\<\@.+?\((?<DEPTH>)|\)\>(?<-DEPTH>)|.?)*(?(DEPTH)(?!))\)\>"
-        Dim matches As MatchCollection = FindPatternInString(inputString, searchPattern.ToString())
+        Dim matches As MatchCollection = FindPatternInString(inputString, searchPattern)
 
         ' Running total of how much shorter result has become than the input.
         Dim sizeDifferential As Integer = 0
@@ -1343,7 +1343,7 @@ Public Class AdvancedDataManipulation
         ' characters. "$1"-style group references are then applied by Regex.Replace.
         Dim result As String = Regex.Replace(inputString, pattern, Regex.Unescape(replacementText))
 
-        log.WriteLog("Result = " & result.ToString())
+        log.WriteLog("Result = " & result)
         log.EndMethod()
         Return result
     End Function
@@ -1501,11 +1501,11 @@ Public Class AdvancedDataManipulation
         Dim splitStrings As String() = Nothing
         ' The delimiter is matched as a whole, case-sensitive string, and empty fields are kept:
         ' "a;;b" gives "a", "", "b".
-        splitStrings = inputString.Split(New String() {delimiter.ToString()}, StringSplitOptions.None)
+        splitStrings = inputString.Split(New String() {delimiter}, StringSplitOptions.None)
 
         log.WriteLog("Number of strings returned = " & splitStrings.Length)
         For i As Integer = 0 To splitStrings.Length - 1
-            log.WriteLog("Result String " & (i + 1).ToString() & " = " & splitStrings(i).ToString())
+            log.WriteLog("Result String " & (i + 1).ToString() & " = " & splitStrings(i))
         Next
 
         log.EndMethod()
@@ -1524,11 +1524,11 @@ Public Class AdvancedDataManipulation
         Dim splitStrings As String() = Nothing
         ' The delimiter is a regular expression here, so characters such as "." or "|" carry their
         ' regex meaning.
-        splitStrings = Regex.Split(inputString.ToString(), delimiter.ToString())
+        splitStrings = Regex.Split(inputString, delimiter)
 
         log.WriteLog("Number of strings returned = " & splitStrings.Length)
         For i As Integer = 0 To splitStrings.Length - 1
-            log.WriteLog("Result String " & (i + 1).ToString() & " = " & splitStrings(i).ToString())
+            log.WriteLog("Result String " & (i + 1).ToString() & " = " & splitStrings(i))
         Next
 
         log.EndMethod()
