@@ -497,33 +497,33 @@ Public Class SharepointDomain
         Dim result As Boolean = False
         ' Spaces become %20 and backslashes become forward slashes, so "Shared Documents\a
         ' b.txt" becomes "Shared%20Documents/a%20b.txt". No other characters are escaped.
-        Dim url64 As String = Replace(url, " ", "%20")
-        url64 = Replace(url64, "\", "/")
-        log.WriteLog("Remote File = " & url64)
-        Dim str As String = "method=remove+documents%3a12.0.4518.1016&service_name=%2f" _
+        Dim encodedUrl As String = Replace(url, " ", "%20")
+        encodedUrl = Replace(encodedUrl, "\", "/")
+        log.WriteLog("Remote File = " & encodedUrl)
+        Dim postData As String = "method=remove+documents%3a12.0.4518.1016&service_name=%2f" _
             & "&url_list=[{0}]"
         ' Removing the site url turns an absolute address into a site-relative one, after
         ' spaces are already %20. For example, a site url ending in "/team/" and a url ending
         ' in "/team/Shared Documents/a.txt" give url_list=[Shared%20Documents/a.txt]. A url
         ' that does not start with the site url is passed through unchanged.
-        str = String.Format(str, Replace(url64, _siteUrl, String.Empty))
-        log.WriteLog("Method      = " & str)
+        postData = String.Format(postData, Replace(encodedUrl, _siteUrl, String.Empty))
+        log.WriteLog("Method      = " & postData)
         Try
             Dim wc As WebClient = New WebClient
             wc.Credentials = _creds
             wc.Headers.Add("Content-Type", "application/x-vermeer-urlencoded")
             wc.Headers.Add("X-Vermeer-Content-Type", "application/x-vermeer-urlencoded")
             Dim response As String = Encoding.UTF8.GetString( _
-                wc.UploadData(_siteUrl & "_vti_bin/_vti_aut/author.dll", "POST", Encoding.UTF8.GetBytes(str)))
+                wc.UploadData(_siteUrl & "_vti_bin/_vti_aut/author.dll", "POST", Encoding.UTF8.GetBytes(postData)))
             log.WriteLog("Result = " & response)
             ' Every exception in this block, including the one thrown for an unexpected
             ' response, is rewrapped by the catch below with the caller's url.
             If Regex.Matches(response, "<p>message=successfully removed documents\n" _
                     & "<p>removed_docs=\n<ul>\n<ul>\n" _
-                    & "<li>document_name=" & Regex.Escape(Replace(url64, _siteUrl, String.Empty))).Count > 0 Then
+                    & "<li>document_name=" & Regex.Escape(Replace(encodedUrl, _siteUrl, String.Empty))).Count > 0 Then
                 result = True
             Else
-                Throw New Exception("Error deleting file: " & url64 & vbCrLf & response)
+                Throw New Exception("Error deleting file: " & encodedUrl & vbCrLf & response)
             End If
         Catch e As Exception
             log.WriteLog("Exception Trapped: " & e.Message, Common.IPLogging.LogLevelEnum.LogLevelError)
@@ -539,13 +539,13 @@ Public Class SharepointDomain
         log.WriteLog("URL         = " & url)
         log.WriteLog("Destination = " & destination)
         Dim result As FileInfo = Nothing
-        Dim url64 As String = Replace(url, " ", "%20")
-        url64 = Replace(url64, "\", "/")
-        log.WriteLog("Remote File = " & url64)
+        Dim encodedUrl As String = Replace(url, " ", "%20")
+        encodedUrl = Replace(encodedUrl, "\", "/")
+        log.WriteLog("Remote File = " & encodedUrl)
         Try
             Dim wc As WebClient = New WebClient
             wc.Credentials = _creds
-            Dim byteStream() As Byte = wc.DownloadData(url64)
+            Dim byteStream() As Byte = wc.DownloadData(encodedUrl)
             log.WriteLog("Download Result = " & byteStream.Length & " byte(s)")
             ' FileMode.Create replaces any existing file at destination. The whole download is
             ' held in memory before it is written.
@@ -573,9 +573,9 @@ Public Class SharepointDomain
         log.WriteLog("URL         = " & url)
         log.WriteLog("File Path   = " & filePath)
         Dim result As Boolean = False
-        Dim url64 As String = Replace(url, " ", "%20")
-        url64 = Replace(url64, "\", "/")
-        log.WriteLog("Remote File = " & url64)
+        Dim encodedUrl As String = Replace(url, " ", "%20")
+        encodedUrl = Replace(encodedUrl, "\", "/")
+        log.WriteLog("Remote File = " & encodedUrl)
         Try
             Dim fs As FileStream = New FileStream(filePath, FileMode.Open, FileAccess.Read)
             Dim br As BinaryReader = New BinaryReader(fs)
@@ -589,7 +589,7 @@ Public Class SharepointDomain
             wc.Credentials = _creds
             ' The file bytes are the body of an HTTP PUT to the encoded url. The method either
             ' returns True or throws.
-            Dim response As Byte() = wc.UploadData(url64, "PUT", bin)
+            Dim response As Byte() = wc.UploadData(encodedUrl, "PUT", bin)
             log.WriteLog("Upload Result = " & Encoding.ASCII.GetString(response))
             result = True
         Catch e As Exception
