@@ -462,7 +462,7 @@ Partial Public Class CreateListItem
         log.StartMethod("AddProperty")
         log.WriteLog("Field = " & field.OuterXml)
 
-        Select Case field.Attributes("Type").value.ToLower
+        Select Case field.Attributes("Type").Value.ToLower
             Case "attachments"
                 'Do Nothing
             Case "boolean"
@@ -470,7 +470,7 @@ Partial Public Class CreateListItem
             Case "choice"
                 ' Each non-null choice node's text becomes one picklist entry, in the order
                 ' the choices are returned.
-                Dim choices As System.Xml.XmlNodeList = _objCommon.SharePointDomain.getChoices(field)
+                Dim choices As System.Xml.XmlNodeList = _objCommon.SharePointDomain.GetChoices(field)
                 Dim listTypes As New ArrayList
                 For Each member As XmlNode In choices
                     If Not IsNothing(member) Then
@@ -498,7 +498,7 @@ Partial Public Class CreateListItem
         If blnValidProperty = False Then
             Dim strMessage As String = "Invalid input of value ("
             strMessage += _properties(strPropertyField) + ") for property field (" + strPropertyField + "), value must be boolean."
-            log.WriteLog(strMessage, Common.IPLogging.LogLevelEnum.logError)
+            log.WriteLog(strMessage, Common.IPLogging.LogLevelEnum.LogError)
             Throw New Exception(strMessage)
         End If
         log.EndMethod()
@@ -512,7 +512,7 @@ Partial Public Class CreateListItem
         If blnValidProperty = False Then
             Dim strMessage As String = "Invalid input of value ("
             strMessage += _properties(strPropertyField) + ") for property field (" + strPropertyField + "), value must be datetime."
-            log.WriteLog(strMessage, Common.IPLogging.LogLevelEnum.logError)
+            log.WriteLog(strMessage, Common.IPLogging.LogLevelEnum.LogError)
             Throw New Exception(strMessage)
         End If
         log.EndMethod()
@@ -526,7 +526,7 @@ Partial Public Class CreateListItem
         If blnValidProperty = False Then
             Dim strMessage As String = "Invalid input of value ("
             strMessage += _properties(strPropertyField) + ") for property field (" + strPropertyField + "), value must be number."
-            log.WriteLog(strMessage, Common.IPLogging.LogLevelEnum.logError)
+            log.WriteLog(strMessage, Common.IPLogging.LogLevelEnum.LogError)
             Throw New Exception(strMessage)
         End If
         log.EndMethod()

@@ -743,7 +743,7 @@ Public Class MonitorListItem
 
         If _propertyNames.Contains("Include New Items") Then
             ' The comparison ignores case, matching how GetPollingCAML reads the value.
-            Select Case _properties("Include New Items").ToString.ToLower
+            Select Case _properties("Include New Items").ToLower
                 Case "true", "false"
                     'nothing to do here
 
@@ -795,7 +795,7 @@ Public Class MonitorListItem
         log.StartMethod("ValidateIncludeUpdatedItems")
 
         If _propertyNames.Contains("Include Updated Items") Then
-            Select Case _properties("Include Updated Items").ToString.ToLower
+            Select Case _properties("Include Updated Items").ToLower
                 Case "true", "false"
                     'nothing to do here
 
