@@ -582,7 +582,7 @@ Public Class CompareMultipleValues
                     Case Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.Equals, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterOrEqual, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessOrEqual, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.NotEquals
                         bln = True
                     Case Else
-                        log.WriteLog("Invalid value provided for Value" & strValueNum & " Compare Operator (value = " & CStr(compareOperator) & ")", IP.Common.IPLogging.LogLevelEnum.ExecutionFailure)
+                        log.WriteLog("Invalid value provided for Value" & strValueNum & " Compare Operator (value = " & CStr(compareOperator) & ")", IP.Common.IPLogging.LogLevelEnum.Error)
                         If _exceptionOnErrors Then
                             Throw New Exception("Invalid value provided for Value" & strValueNum & " Compare Operator (value = " & CStr(compareOperator) & ")")
                         End If
@@ -594,7 +594,7 @@ Public Class CompareMultipleValues
                         bln = True
                 End Select
             Case Else
-                log.WriteLog("Invalid value provided for Value" & strValueNum & " Compare Operator (value = " & CStr(compareOperator) & ")", IP.Common.IPLogging.LogLevelEnum.ExecutionFailure)
+                log.WriteLog("Invalid value provided for Value" & strValueNum & " Compare Operator (value = " & CStr(compareOperator) & ")", IP.Common.IPLogging.LogLevelEnum.Error)
                 If _exceptionOnErrors Then
                     Throw New Exception("Invalid value provided for Value" & strValueNum & " Compare Operator (value = " & CStr(compareOperator) & ")")
                 End If
@@ -622,7 +622,7 @@ Public Class CompareMultipleValues
             Case Pellelix.IP.Common.AdvancedDataManipulation.CompareTypeEnum.Number, Pellelix.IP.Common.AdvancedDataManipulation.CompareTypeEnum.StringCaseInsensitive, Pellelix.IP.Common.AdvancedDataManipulation.CompareTypeEnum.StringCaseSensitive
                 bln = True
             Case Else
-                log.WriteLog("Invalid value provided for Value" & strValueNum & " Compare Type (value = " & CStr(compareType) & ")", IP.Common.IPLogging.LogLevelEnum.ExecutionFailure)
+                log.WriteLog("Invalid value provided for Value" & strValueNum & " Compare Type (value = " & CStr(compareType) & ")", IP.Common.IPLogging.LogLevelEnum.Error)
                 If _exceptionOnErrors Then
                     Throw New Exception("Invalid value provided for Value" & strValueNum & " Compare Type (value = " & CStr(compareType) & ")")
                 End If
@@ -660,7 +660,7 @@ Public Class CompareMultipleValues
             If blnCompareType And blnCompareOperator And blnInput1 And blnInput2 Then
                 bln = True
             Else
-                log.WriteLog("To process a value set the Compare Type, Compare Operator, Input1 and Input2 fields must all be selected. (Value Set = Value" & strValueNum & ")", IP.Common.IPLogging.LogLevelEnum.ExecutionFailure)
+                log.WriteLog("To process a value set the Compare Type, Compare Operator, Input1 and Input2 fields must all be selected. (Value Set = Value" & strValueNum & ")", IP.Common.IPLogging.LogLevelEnum.Error)
                 If _exceptionOnErrors Then
                     Throw New Exception("To process a value set the Compare Type, Compare Operator, Input1 and Input2 fields must all be selected. (Value Set = Value" & strValueNum & ")")
                 End If

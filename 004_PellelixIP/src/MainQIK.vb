@@ -230,7 +230,7 @@ Imports Pellelix.IP.Common
         ' The check is made on the value after inline manipulation. A manipulation that yields
         ' empty text fails here even if the raw input was not blank.
         If _properties("Input String") = String.Empty Then
-            log.WriteLog("Input String cannot be blank", IPLogging.LogLevelEnum.Errors)
+            log.WriteLog("Input String cannot be blank", IPLogging.LogLevelEnum.Error)
             Throw New Exception("Input string cannot be blank.")
         End If
 
@@ -243,7 +243,7 @@ Imports Pellelix.IP.Common
         log.StartMethod("ValidatePattern")
 
         If _properties("Pattern") = String.Empty Then
-            log.WriteLog("Pattern cannot be blank", IPLogging.LogLevelEnum.Errors)
+            log.WriteLog("Pattern cannot be blank", IPLogging.LogLevelEnum.Error)
             Throw New Exception("Pattern cannot be blank.")
         End If
 
@@ -370,7 +370,7 @@ End Class
 
             _splitFields = advDM.SplitStringByDelimiter(_properties("Input String"), _properties("Split Delimiter"), useRegEx)
         Catch ex As Exception
-            log.WriteLog("Exception trapped: " & ex.Message, IPLogging.LogLevelEnum.Errors)
+            log.WriteLog("Exception trapped: " & ex.Message, IPLogging.LogLevelEnum.Error)
             ' Only the message of the original exception is carried into the new one, with a
             ' prefix added.
             Throw New Exception("Error while splitting fields: " & ex.Message)
@@ -378,7 +378,7 @@ End Class
 
         ' This only logs a warning. The truncation itself happens in PublishFields.
         If _splitFields.Length > _maxFields Then
-            log.WriteLog("More than " & _maxFields.ToString & " fields were included in Input String, output will only include first " & _maxFields.ToString, IPLogging.LogLevelEnum.Warnings)
+            log.WriteLog("More than " & _maxFields.ToString & " fields were included in Input String, output will only include first " & _maxFields.ToString, IPLogging.LogLevelEnum.Warning)
         End If
 
         log.EndMethod()
@@ -444,7 +444,7 @@ End Class
         ' FieldNN outputs are not published at all.
         If _splitFields.Length > _maxFields Then
 
-            log.WriteLog("Truncating to " & _maxFields & " field entries from total of " & _splitFields.Length, IPLogging.LogLevelEnum.Warnings)
+            log.WriteLog("Truncating to " & _maxFields & " field entries from total of " & _splitFields.Length, IPLogging.LogLevelEnum.Warning)
 
             For i = 0 To _maxFields - 1
                 log.WriteLog("Field" & (i + 1).ToString.PadLeft(2, "0") & " = " & _splitFields(i).ToString)
@@ -507,7 +507,7 @@ End Class
         log.StartMethod("ValidateInputString")
 
         If _properties("Input String") = String.Empty Then
-            log.WriteLog("Input String cannot be blank", IPLogging.LogLevelEnum.Errors)
+            log.WriteLog("Input String cannot be blank", IPLogging.LogLevelEnum.Error)
             Throw New Exception("Input string cannot be blank.")
         End If
 
@@ -533,7 +533,7 @@ End Class
         ' Only emptiness is checked, on the manipulated value. The default ";" applies when
         ' the designer leaves it unchanged.
         If _properties("Split Delimiter") = String.Empty Then
-            log.WriteLog("String Delimiter cannot be blank", IPLogging.LogLevelEnum.Errors)
+            log.WriteLog("String Delimiter cannot be blank", IPLogging.LogLevelEnum.Error)
             Throw New Exception("String Delimiter cannot be blank.")
         End If
 
