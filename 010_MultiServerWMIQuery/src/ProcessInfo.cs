@@ -37,7 +37,7 @@ namespace MultiServerWMIQuery
                     {
                         string[] result = new string[2];
 
-                        mo.InvokeMethod("GetOwner", (object[])result);
+                        mo.InvokeMethod("GetOwner", result);
 
                         // A process with no CreationDate or WorkingSetSize reports
                         // DateTime.MinValue and 0, not the previous process's values.
