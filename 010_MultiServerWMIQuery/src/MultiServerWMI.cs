@@ -207,9 +207,9 @@ namespace MultiServerWMIQuery
 
                         var pcProcessInfoSet = GetProcessInfoResults(pcProcessInfoResults);
 
-                        int piFilterCount2 = response.WithFiltering().PublishRange(pcProcessInfoSet);
+                        int pcProcessInfoFilterCount = response.WithFiltering().PublishRange(pcProcessInfoSet);
 
-                        response.Publish("Total Process Count", piFilterCount2);
+                        response.Publish("Total Process Count", pcProcessInfoFilterCount);
                         break;
                 }
 
