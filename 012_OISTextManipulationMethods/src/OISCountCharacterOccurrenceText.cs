@@ -33,14 +33,10 @@ public class OISCountCharacterOccurrenceText
 	[PellelixMethod]
 	public void countOccurrence()
 	{
-	char firstChar;
-
 		// An empty text leaves the count at 0.
 		foreach( char ch in texttoparse )
 		{
-			firstChar = ch;
-
-			if( character == firstChar )
+			if( character == ch )
 				occurrencesFound++;
 		}
 	}
