@@ -52,7 +52,7 @@ public class OISBlankLineSearchandDestroyText
 					tempFileSW.WriteLine(lineText);
 				}
 
-				lineCountOld = lineCountOld = lineCountOld + 1;
+				lineCountOld = lineCountOld + 1;
 			}
 
 			tempFileSR.Close();
@@ -63,7 +63,7 @@ public class OISBlankLineSearchandDestroyText
 		StreamReader newFileSR = new StreamReader(textfilenamepath);
 			while ((lineText = newFileSR.ReadLine()) != null )
 			{
-				lineCountNew = lineCountNew = lineCountNew + 1;
+				lineCountNew = lineCountNew + 1;
 			}
 
 			newFileSR.Close();

@@ -75,7 +75,7 @@ public class OISKeywordRangeSearchandDestroyText
       				if(lineText!=null)
       				{
 					foundText = lineText.Contains(searchtext);
-					lineCount = lineCount = lineCount + 1;
+					lineCount = lineCount + 1;
 				}
 
 			} while(lineText != null && !foundText);
@@ -102,13 +102,13 @@ public class OISKeywordRangeSearchandDestroyText
 				for ( int i = 0 ; i < lineNum ; i++ )
 				{
 					tempFileSR.ReadLine();
-					lineCountOld = lineCountOld = lineCountOld + 1;
+					lineCountOld = lineCountOld + 1;
 				}
 
 				while ((lineText = tempFileSR.ReadLine()) != null )
 				{
 					tempFileSW.WriteLine(lineText);
-					lineCountOld = lineCountOld = lineCountOld + 1;
+					lineCountOld = lineCountOld + 1;
 				}
 			}
 					else
@@ -116,7 +116,7 @@ public class OISKeywordRangeSearchandDestroyText
 
 						while ((lineText = tempFileSR.ReadLine()) != null )
 						{
-							lineCountOld = lineCountOld = lineCountOld + 1;
+							lineCountOld = lineCountOld + 1;
 							// Keeps only the lines ahead of the match, e.g. a match on line 3
 							// keeps lines 1 and 2; with no match every line is kept.
 							if (lineCountOld < lineNum || !foundText)
@@ -135,7 +135,7 @@ public class OISKeywordRangeSearchandDestroyText
 		StreamReader newFileSR = new StreamReader(textfilenamepath);
 			while ((lineText = newFileSR.ReadLine()) != null )
 			{
-				lineCountNew = lineCountNew = lineCountNew + 1;
+				lineCountNew = lineCountNew + 1;
 			}
 
 			newFileSR.Close();

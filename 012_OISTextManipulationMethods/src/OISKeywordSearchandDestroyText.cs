@@ -135,7 +135,7 @@ public class OISKeywordSearchandDestroyText
 				break;
 				}
 
-				lineCountOld = lineCountOld = lineCountOld + 1;
+				lineCountOld = lineCountOld + 1;
 			}
 
 			tempFileSR.Close();
@@ -146,7 +146,7 @@ public class OISKeywordSearchandDestroyText
 		StreamReader newFileSR = new StreamReader(textfilenamepath);
 			while ((lineText = newFileSR.ReadLine()) != null )
 			{
-				lineCountNew = lineCountNew = lineCountNew + 1;
+				lineCountNew = lineCountNew + 1;
 			}
 
 			newFileSR.Close();
