@@ -366,11 +366,11 @@ namespace RecycleBinPellelix
                             while (dr.Read())
                             {
                                 LogMessageToFile("Number of datareader field : " + dr.VisibleFieldCount);
-                                PellelixPolicies DatabaseList = new PellelixPolicies();
-                                DatabaseList.DateTime = Convert.ToString(dr["LastModified"]);
-                                DatabaseList.Name = Convert.ToString(dr["Name"]);
-                                DatabaseList.UniqueID = Convert.ToString(dr["UniqueID"]);
-                                TmpList.Add(DatabaseList);
+                                PellelixPolicies policy = new PellelixPolicies();
+                                policy.DateTime = Convert.ToString(dr["LastModified"]);
+                                policy.Name = Convert.ToString(dr["Name"]);
+                                policy.UniqueID = Convert.ToString(dr["UniqueID"]);
+                                TmpList.Add(policy);
                             }
                             dr.Close();
                         }
