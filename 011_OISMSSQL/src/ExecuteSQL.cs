@@ -42,8 +42,7 @@ namespace OISMSSQL
             string sqlText = "";
             // Call 3 uses the same procedure as 1 with different parameters; an unknown id returns
             // an empty name.
-            Int32 a = spID;
-            switch (a)
+            switch (spID)
             {
                 case 1:  sqlText = "sp_GetOISVariableInfo";
                     break;
