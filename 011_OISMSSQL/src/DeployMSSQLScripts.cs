@@ -111,7 +111,7 @@ namespace OISMSSQL
             string invar = "";
             string inscriptchk = "";
             string scriptno = "";
-            string baleet = "";
+            string scriptInputName = "";
 
             int validScriptCount = 0;
 
@@ -131,13 +131,13 @@ namespace OISMSSQL
             for (int i = 1; i <= scriptCount; i++)
             {
                 scriptno = i.ToString().PadLeft(padValue, '0');
-                baleet = "SQL Script " + scriptno;
-                if (request.Inputs[baleet].AsString().Length == 0)
+                scriptInputName = "SQL Script " + scriptno;
+                if (request.Inputs[scriptInputName].AsString().Length == 0)
                 {
                     continue;
                 }
                 // An invalid path makes FileInfo throw ArgumentException.
-                System.IO.FileInfo sqlScriptFile = new System.IO.FileInfo(request.Inputs[baleet].AsString());
+                System.IO.FileInfo sqlScriptFile = new System.IO.FileInfo(request.Inputs[scriptInputName].AsString());
                 sqlScriptName = sqlScriptFile.Name;
                 // The trailing backslash matches the Path format used by the XML activity.
                 sqlScriptPath = sqlScriptFile.DirectoryName.ToString() + "\\";
