@@ -138,8 +138,8 @@ namespace OISMSSQL
             string xmlReturn = "";
 
             string zero = "";
-            string input1 = "";
-            string input2 = "";
+            string queryInput = "";
+            string dataSetNameInput = "";
 
             int validQueryCount = 0;
 
@@ -148,9 +148,9 @@ namespace OISMSSQL
             for (int i = 1; i <= queryCount; i++)
             {
                 zero = i.ToString().PadLeft(padValue, '0');
-                input1 = request.Inputs[zero + " SQL Query"].AsString();
-                input2 = request.Inputs[zero + " SQL Dataset Name"].AsString();
-                if ((input1.Length > 0) && (input2.Length > 0))
+                queryInput = request.Inputs[zero + " SQL Query"].AsString();
+                dataSetNameInput = request.Inputs[zero + " SQL Dataset Name"].AsString();
+                if ((queryInput.Length > 0) && (dataSetNameInput.Length > 0))
                 {
                     validQueryCount = validQueryCount + 1;
                 }
