@@ -134,12 +134,12 @@ namespace StandardOISLogging
                 //** Required Return 
                 //*******************************
 
-                IEnumerable<OISLogInfoAdapter> tempIEnumerable = GetOISLogData(oisLogData);
+                IEnumerable<OISLogInfoAdapter> oisLogInfo = GetOISLogData(oisLogData);
 
                 // PublishRange enumerates GetOISLogData lazily, and that reads
                 // standardOISLogDirectory, so the directory must be assigned before this call. The
                 // returned count becomes Log Count.
-                int count = response.WithFiltering().PublishRange(tempIEnumerable);
+                int count = response.WithFiltering().PublishRange(oisLogInfo);
 
                 response.Publish("Log Count", count);
 
@@ -174,13 +174,13 @@ namespace StandardOISLogging
                         // Each status label gets the "6 - Retrieving Log Data  " prefix in the
                         // file copy. The whole row is searched, so the same text in any other
                         // field is changed too.
-                        string oilLogSearchDescripton = oisLog.Replace("0 - Start", "6 - Retrieving Log Data  0 - Start");
-                        oilLogSearchDescripton = oilLogSearchDescripton.Replace("1 - Success", "6 - Retrieving Log Data  1 - Success");
-                        oilLogSearchDescripton = oilLogSearchDescripton.Replace("2 - Warning", "6 - Retrieving Log Data  2 - Warning");
-                        oilLogSearchDescripton = oilLogSearchDescripton.Replace("3 - Failure", "6 - Retrieving Log Data  3 - Failure");
-                        oilLogSearchDescripton = oilLogSearchDescripton.Replace("4 - Completed", "6 - Retrieving Log Data  4 - Completed");
+                        string oisLogSearchDescription = oisLog.Replace("0 - Start", "6 - Retrieving Log Data  0 - Start");
+                        oisLogSearchDescription = oisLogSearchDescription.Replace("1 - Success", "6 - Retrieving Log Data  1 - Success");
+                        oisLogSearchDescription = oisLogSearchDescription.Replace("2 - Warning", "6 - Retrieving Log Data  2 - Warning");
+                        oisLogSearchDescription = oisLogSearchDescription.Replace("3 - Failure", "6 - Retrieving Log Data  3 - Failure");
+                        oisLogSearchDescription = oisLogSearchDescription.Replace("4 - Completed", "6 - Retrieving Log Data  4 - Completed");
 
-                        wf.writeToFile(fileToWrite, oilLogSearchDescripton);
+                        wf.writeToFile(fileToWrite, oisLogSearchDescription);
                     }
 
                     // Published with a trailing backslash. When file output is disabled, nothing

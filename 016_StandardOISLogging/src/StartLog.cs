@@ -165,10 +165,10 @@ namespace StandardOISLogging
                 //** Required Return 
                 //*******************************
 
-                IEnumerable<OISLogInfoAdapter> tempIEnumerable = GetOISLogData(oisLogData);
+                IEnumerable<OISLogInfoAdapter> oisLogInfo = GetOISLogData(oisLogData);
                 // Enumeration is lazy and reads standardOISLogDirectory, which is assigned above
                 // before this call.
-                response.WithFiltering().PublishRange(tempIEnumerable);
+                response.WithFiltering().PublishRange(oisLogInfo);
 
                 //*******************************
                 //** Optional Second Return 

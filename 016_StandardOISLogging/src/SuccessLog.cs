@@ -170,10 +170,10 @@ namespace StandardOISLogging
                 //** Required Return 
                 //*******************************
 
-                IEnumerable<OISLogInfoAdapter> tempIEnumerable = GetOISLogData(oisLogData);
+                IEnumerable<OISLogInfoAdapter> oisLogInfo = GetOISLogData(oisLogData);
                 // Publishing enumerates GetOISLogData, which reads standardOISLogDirectory, so
                 // that field is assigned first. The returned count is not published here.
-                response.WithFiltering().PublishRange(tempIEnumerable);
+                response.WithFiltering().PublishRange(oisLogInfo);
 
                 //*******************************
                 //** Optional Second Return 
