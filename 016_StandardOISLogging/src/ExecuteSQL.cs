@@ -201,9 +201,9 @@ namespace StandardOISLogging
                     //SELECT
                     case 3:
                         {
-                            SqlParameter paramRequriesRestart = sqlCommand.Parameters.Add("@RequiresRestart", SqlDbType.Bit);
-                            paramRequriesRestart.Direction = ParameterDirection.Input;
-                            paramRequriesRestart.Value = sqlRequiresRestart;
+                            SqlParameter paramRequiresRestart = sqlCommand.Parameters.Add("@RequiresRestart", SqlDbType.Bit);
+                            paramRequiresRestart.Direction = ParameterDirection.Input;
+                            paramRequiresRestart.Value = sqlRequiresRestart;
                             break;
                         }
                     default:
