@@ -379,7 +379,7 @@ Public Class CompareMultipleValues
 
         Dim valueNum As Integer = 0
 
-        Dim bln As Boolean
+        Dim result As Boolean
         ' Unlike the parameterless instances used elsewhere, this one gets the response and the
         ' error mode for its Compare calls.
         Dim objADM As New Pellelix.IP.Common.AdvancedDataManipulation(_response, _exceptionOnErrors)
@@ -388,12 +388,12 @@ Public Class CompareMultipleValues
             ' The getters below read _properties by key. They are only called once
             ' ValidateValueSet has confirmed that all four of the set's inputs are present.
             If ValidateValueSet(valueNum) = True Then
-                bln = objADM.Compare(GetValueInput1(valueNum), _
-                                     GetValueInput2(valueNum), _
-                                     GetValueCompareType(valueNum), _
-                                     GetValueCompareOperator(valueNum))
-                PublishValueResult(valueNum, bln)
-                UpdateComparisonFormula(valueNum, bln)
+                result = objADM.Compare(GetValueInput1(valueNum), _
+                                        GetValueInput2(valueNum), _
+                                        GetValueCompareType(valueNum), _
+                                        GetValueCompareOperator(valueNum))
+                PublishValueResult(valueNum, result)
+                UpdateComparisonFormula(valueNum, result)
             End If
         Next
 
@@ -441,9 +441,9 @@ Public Class CompareMultipleValues
 
         log.StartMethod("PublishInputsAsOutput")
 
-        For valueNum As Integer = 0 To _propertyNames.Count - 1
-            log.WriteLog(_propertyNames(valueNum) & " = " & _properties(_propertyNames(valueNum)))
-            _response.Publish(_propertyNames(valueNum), _properties(_propertyNames(valueNum)))
+        For i As Integer = 0 To _propertyNames.Count - 1
+            log.WriteLog(_propertyNames(i) & " = " & _properties(_propertyNames(i)))
+            _response.Publish(_propertyNames(i), _properties(_propertyNames(i)))
         Next
 
         log.EndMethod()
@@ -567,7 +567,7 @@ Public Class CompareMultipleValues
         log.StartMethod("ValidateValueCompareOperator")
 
         Dim strValueNum As String = valueNum.ToString.PadLeft(2, "0")
-        Dim bln As Boolean = False
+        Dim isValid As Boolean = False
         Dim compareOperator As Common.AdvancedDataManipulation.CompareOperatorEnum
         Dim compareType As Common.AdvancedDataManipulation.CompareTypeEnum
 
@@ -580,7 +580,7 @@ Public Class CompareMultipleValues
                 ' operator is a failure, as an invalid type is.
                 Select Case compareOperator
                     Case Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.Equals, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterOrEqual, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessOrEqual, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.NotEquals
-                        bln = True
+                        isValid = True
                     Case Else
                         log.WriteLog("Invalid value provided for Value" & strValueNum & " Compare Operator (value = " & CStr(compareOperator) & ")", IP.Common.IPLogging.LogLevelEnum.Error)
                         If _exceptionOnErrors Then
@@ -591,7 +591,7 @@ Public Class CompareMultipleValues
                 ' Both string types accept all eight operators, including the pattern ones.
                 Select Case compareOperator
                     Case Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.Equals, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterOrEqual, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessOrEqual, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.NotEquals, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.Like, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.NotLike
-                        bln = True
+                        isValid = True
                 End Select
             Case Else
                 log.WriteLog("Invalid value provided for Value" & strValueNum & " Compare Operator (value = " & CStr(compareOperator) & ")", IP.Common.IPLogging.LogLevelEnum.Error)
@@ -600,11 +600,11 @@ Public Class CompareMultipleValues
                 End If
         End Select
 
-        log.WriteLog("Value" & strValueNum & " Compare Operator = " & compareType & " (valid value = " & bln.ToString & ")")
+        log.WriteLog("Value" & strValueNum & " Compare Operator = " & compareType & " (valid value = " & isValid.ToString & ")")
 
         log.EndMethod()
 
-        Return bln
+        Return isValid
 
     End Function
     Private Function ValidateValueCompareType(ByVal valueNum As Integer) As Boolean
@@ -612,7 +612,7 @@ Public Class CompareMultipleValues
         log.StartMethod("ValidateValueCompareType")
 
         Dim strValueNum As String = valueNum.ToString.PadLeft(2, "0")
-        Dim bln As Boolean = False
+        Dim isValid As Boolean = False
 
         Dim compareType As Common.AdvancedDataManipulation.CompareTypeEnum
 
@@ -620,7 +620,7 @@ Public Class CompareMultipleValues
 
         Select Case compareType
             Case Pellelix.IP.Common.AdvancedDataManipulation.CompareTypeEnum.Number, Pellelix.IP.Common.AdvancedDataManipulation.CompareTypeEnum.StringCaseInsensitive, Pellelix.IP.Common.AdvancedDataManipulation.CompareTypeEnum.StringCaseSensitive
-                bln = True
+                isValid = True
             Case Else
                 log.WriteLog("Invalid value provided for Value" & strValueNum & " Compare Type (value = " & CStr(compareType) & ")", IP.Common.IPLogging.LogLevelEnum.Error)
                 If _exceptionOnErrors Then
@@ -628,11 +628,11 @@ Public Class CompareMultipleValues
                 End If
         End Select
 
-        log.WriteLog("Value" & strValueNum & " Compare Type = " & compareType & " (valid value = " & bln.ToString & ")")
+        log.WriteLog("Value" & strValueNum & " Compare Type = " & compareType & " (valid value = " & isValid.ToString & ")")
 
         log.EndMethod()
 
-        Return bln
+        Return isValid
 
     End Function
     ''' <summary>
@@ -645,7 +645,7 @@ Public Class CompareMultipleValues
         log.StartMethod("ValidateValuePropertiesAllSelected")
 
         Dim strValueNum As String = valueNum.ToString.PadLeft(2, "0")
-        Dim bln As Boolean = False
+        Dim isValid As Boolean = False
         Dim blnCompareType As Boolean
         Dim blnCompareOperator As Boolean
         Dim blnInput1 As Boolean
@@ -658,7 +658,7 @@ Public Class CompareMultipleValues
 
         If blnCompareType Or blnCompareOperator Or blnInput1 Or blnInput2 Then
             If blnCompareType And blnCompareOperator And blnInput1 And blnInput2 Then
-                bln = True
+                isValid = True
             Else
                 log.WriteLog("To process a value set the Compare Type, Compare Operator, Input1 and Input2 fields must all be selected. (Value Set = Value" & strValueNum & ")", IP.Common.IPLogging.LogLevelEnum.Error)
                 If _exceptionOnErrors Then
@@ -667,11 +667,11 @@ Public Class CompareMultipleValues
             End If
         End If
 
-        log.WriteLog("Result = " & bln.ToString)
+        log.WriteLog("Result = " & isValid.ToString)
 
         log.EndMethod()
 
-        Return bln
+        Return isValid
 
     End Function
     ''' <summary>
@@ -682,19 +682,19 @@ Public Class CompareMultipleValues
 
         log.StartMethod("ValidateValueSet")
 
-        Dim bln As Boolean = False
+        Dim isValid As Boolean = False
 
         If ValidateValuePropertiesAllSelected(valueNum) Then
             If ValidateValueCompareType(valueNum) Then
                 If ValidateValueCompareOperator(valueNum) Then
-                    bln = True
+                    isValid = True
                 End If
             End If
         End If
 
         log.EndMethod()
 
-        Return bln
+        Return isValid
 
     End Function
 
