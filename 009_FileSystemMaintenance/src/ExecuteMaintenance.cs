@@ -24,14 +24,14 @@ namespace FileSystemMaintenance
 		{
 			try
 			{
-				//Variables for deleting directories
+				//Variables for deleting files
 				DateTime creationTime;
 				// Cutoff point: with 30 days, items created more than 30 days before now count as
 				// "is more than".
-				DateTime retentionDays = DateTime.Now.AddDays(-retentionDaysFilter);
+				DateTime retentionCutoff = DateTime.Now.AddDays(-retentionDaysFilter);
 
 				//Declare the Report Lists
-				List<string> delDirs = new List<string>();
+				List<string> delFiles = new List<string>();
 
 				//Inititality if the Source is Valid; if not, do nothing
 				if (fileDir.Exists)
@@ -51,22 +51,22 @@ namespace FileSystemMaintenance
 							case "(no age filter)":
 								// Entries are joined with ';'. MaintInfoAdapter splits on that
 								// character, so a ';' inside a path shifts the fields it reads.
-								delDirs.Add(uncPath + ";" + nonUNCPath + ";" + creationTime + ";" + age.TotalDays.ToString());
+								delFiles.Add(uncPath + ";" + nonUNCPath + ";" + creationTime + ";" + age.TotalDays.ToString());
 								if (delete) { file.Delete(); }
 								break;
 							case "is less than":
 								// The upper bound leaves out items with creation times after this
 								// object was created.
-								if ((creationTime > retentionDays) && (creationTime < currentTime))
+								if ((creationTime > retentionCutoff) && (creationTime < currentTime))
 								{
-									delDirs.Add(uncPath + ";" + nonUNCPath + ";" + creationTime + ";" + age.TotalDays.ToString());
+									delFiles.Add(uncPath + ";" + nonUNCPath + ";" + creationTime + ";" + age.TotalDays.ToString());
 									if (delete) { file.Delete(); }
 								}
 								break;
 							case "is more than":
-								if (creationTime < retentionDays)
+								if (creationTime < retentionCutoff)
 								{
-									delDirs.Add(uncPath + ";" + nonUNCPath + ";" + creationTime + ";" + age.TotalDays.ToString());
+									delFiles.Add(uncPath + ";" + nonUNCPath + ";" + creationTime + ";" + age.TotalDays.ToString());
 									if (delete) { file.Delete(); }
 								}
 								break;
@@ -75,7 +75,7 @@ namespace FileSystemMaintenance
 				}
 				// An age filter value that matches no case adds nothing, so the returned list is
 				// empty.
-				return delDirs;
+				return delFiles;
 			}
 			catch
 			{
@@ -94,7 +94,7 @@ namespace FileSystemMaintenance
 			{
 				//Variables for deleting directories
 				DateTime creationTime;
-				DateTime retentionDays = DateTime.Now.AddDays(-retentionDaysFilter);
+				DateTime retentionCutoff = DateTime.Now.AddDays(-retentionDaysFilter);
 
 				//Declare the Report Lists
 				List<string> delDirs = new List<string>();
@@ -118,14 +118,14 @@ namespace FileSystemMaintenance
 								if (delete) { dir.Delete(true); }
 								break;
 							case "is less than":
-								if ((creationTime > retentionDays) && (creationTime < currentTime))
+								if ((creationTime > retentionCutoff) && (creationTime < currentTime))
 								{
 									delDirs.Add(uncPath + ";" + nonUNCPath + ";" + creationTime + ";" + age.TotalDays.ToString());
 									if (delete) { dir.Delete(true); }
 								}
 								break;
 							case "is more than":
-								if (creationTime < retentionDays)
+								if (creationTime < retentionCutoff)
 								{
 									delDirs.Add(uncPath + ";" + nonUNCPath + ";" + creationTime + ";" + age.TotalDays.ToString());
 									if (delete) { dir.Delete(true); }
