@@ -284,7 +284,7 @@ Public Class CompareMultipleValues
 
         ' Only reached for sets whose four inputs were confirmed present, so the key exists.
         Dim valueCompareOperator As String = _properties("Value" & strValueNum & " Compare Operator")
-        log.WriteLog("Value" & strValueNum & " Compare Operator = " & valueCompareOperator.ToString)
+        log.WriteLog("Value" & strValueNum & " Compare Operator = " & valueCompareOperator)
 
         log.EndMethod()
 
@@ -325,7 +325,7 @@ Public Class CompareMultipleValues
         Dim strValueNum As String = valueNum.ToString.PadLeft(2, "0")
 
         Dim valueCompareType As String = _properties("Value" & strValueNum & " Compare Type")
-        log.WriteLog("Value" & strValueNum & " Compare Type = " & valueCompareType.ToString)
+        log.WriteLog("Value" & strValueNum & " Compare Type = " & valueCompareType)
 
         log.EndMethod()
 

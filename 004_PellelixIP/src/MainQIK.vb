@@ -447,15 +447,15 @@ End Class
             log.WriteLog("Truncating to " & _maxFields & " field entries from total of " & _splitFields.Length, IPLogging.LogLevelEnum.Warning)
 
             For i = 0 To _maxFields - 1
-                log.WriteLog("Field" & (i + 1).ToString.PadLeft(2, "0") & " = " & _splitFields(i).ToString)
-                _response.Publish("Field" & (i + 1).ToString.PadLeft(2, "0"), _splitFields(i).ToString)
+                log.WriteLog("Field" & (i + 1).ToString.PadLeft(2, "0") & " = " & _splitFields(i))
+                _response.Publish("Field" & (i + 1).ToString.PadLeft(2, "0"), _splitFields(i))
             Next
 
         Else
 
             For i = 0 To _splitFields.Length - 1
-                log.WriteLog("Field" & (i + 1).ToString.PadLeft(2, "0") & " = " & _splitFields(i).ToString)
-                _response.Publish("Field" & (i + 1).ToString.PadLeft(2, "0"), _splitFields(i).ToString)
+                log.WriteLog("Field" & (i + 1).ToString.PadLeft(2, "0") & " = " & _splitFields(i))
+                _response.Publish("Field" & (i + 1).ToString.PadLeft(2, "0"), _splitFields(i))
             Next
 
         End If
@@ -600,19 +600,19 @@ Public Class TransformData
 
             ' Every field node must have a Type attribute. A Type other than datetime, number
             ' or string, in any letter case, declares no output for the field.
-            dataType = node.Attributes("Type").Value.ToString.ToLower
+            dataType = node.Attributes("Type").Value.ToLower
 
             If dataType = "datetime" Then
 
-                _designer.AddOutput(node.Attributes("OutputName").Value.ToString).WithDescription("[Input Name: " & node.Attributes("InputName").Value.ToString & "] " & fldOutputDescription).AsDateTime()
+                _designer.AddOutput(node.Attributes("OutputName").Value).WithDescription("[Input Name: " & node.Attributes("InputName").Value & "] " & fldOutputDescription).AsDateTime()
 
             ElseIf dataType = "number" Then
 
-                _designer.AddOutput(node.Attributes("OutputName").Value.ToString).WithDescription("[Input Name: " & node.Attributes("InputName").Value.ToString & "] " & fldOutputDescription).AsNumber()
+                _designer.AddOutput(node.Attributes("OutputName").Value).WithDescription("[Input Name: " & node.Attributes("InputName").Value & "] " & fldOutputDescription).AsNumber()
 
             ElseIf dataType = "string" Then
 
-                _designer.AddOutput(node.Attributes("OutputName").Value.ToString).WithDescription("[Input Name: " & node.Attributes("InputName").Value.ToString & "] " & fldOutputDescription).AsString()
+                _designer.AddOutput(node.Attributes("OutputName").Value).WithDescription("[Input Name: " & node.Attributes("InputName").Value & "] " & fldOutputDescription).AsString()
 
             End If
 
@@ -636,13 +636,13 @@ Public Class TransformData
                 ' A field is required only when it has a Required attribute whose value is
                 ' "true" in any letter case. If the attribute is missing, the field is not
                 ' required.
-                If attr.Name = "Required" And attr.Value.ToString.ToLower = "true" Then fldRequired = True
+                If attr.Name = "Required" And attr.Value.ToLower = "true" Then fldRequired = True
             Next
 
             If fldRequired Then
-                _designer.AddInput(node.Attributes("InputName").Value.ToString)
+                _designer.AddInput(node.Attributes("InputName").Value)
             Else
-                _designer.AddInput(node.Attributes("InputName").Value.ToString).NotRequired
+                _designer.AddInput(node.Attributes("InputName").Value).NotRequired
             End If
 
         Next
