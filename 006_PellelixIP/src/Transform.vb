@@ -286,7 +286,7 @@ Public Class Transform
                 ' in any letter case, the last one wins. A field without InputName, or a
                 ' Nothing argument, raises inside the Try. Constructor validation makes every
                 ' field carry InputName.
-                If field.Attributes("InputName").Value.ToString.ToLower = InputName.ToLower Then
+                If field.Attributes("InputName").Value.ToLower = InputName.ToLower Then
 
                     returnValue = field
 
@@ -718,7 +718,7 @@ Public Class Transform
             ' Method is compared without regard to case, so "Regex" and "REGEX" both turn on
             ' regular expressions. Any other value, including an empty one, keeps plain
             ' replacement.
-            If transform.Attributes(validReplaceTransformOptionalAttributes).Value.ToString.ToLower = "regex" Then
+            If transform.Attributes(validReplaceTransformOptionalAttributes).Value.ToLower = "regex" Then
                 useRegex = True
             End If
         End If
@@ -878,7 +878,7 @@ Public Class Transform
             Case "InputName", "OutputName", "OutputDescription", "Required"
                 returnValue = True
             Case "Type"
-                Select Case attribute.Value.ToString.ToLower
+                Select Case attribute.Value.ToLower
                     Case "string", "datetime", "number"
                         returnValue = True
                 End Select
@@ -930,7 +930,7 @@ Public Class Transform
             ' or "HOURS", is rejected here, because the apply step looks for the exact
             ' spelling. Unrelated attribute names pass, and so does a DateAdd with no
             ' attributes at all.
-            Select Case attribute.Name.ToString.ToLower
+            Select Case attribute.Name.ToLower
                 Case "days"
                     If attribute.Name <> "Days" Then
                         invalidOptionalAttributeFound = True
@@ -1013,7 +1013,7 @@ Public Class Transform
 
             For Each attribute As XmlAttribute In field.Attributes
 
-                Select Case attribute.Name.ToString.ToLower
+                Select Case attribute.Name.ToLower
                     Case "outputdescription"
                         If attribute.Name = "OutputDescription" Then
                             log.WriteLog("     Valid Attribute Found: " & attribute.Name)
@@ -1107,7 +1107,7 @@ Public Class Transform
         For Each attribute As XmlAttribute In transform.Attributes
 
             ' Only a miscased "Character" is rejected. Other unknown attribute names pass.
-            Select Case attribute.Name.ToString.ToLower
+            Select Case attribute.Name.ToLower
                 Case "character"
                     If attribute.Name <> "Character" Then
                         invalidOptionalAttributeFound = True
@@ -1176,7 +1176,7 @@ Public Class Transform
         For Each attribute As XmlAttribute In transform.Attributes
 
             ' Only a miscased "Character" is rejected. Other unknown attribute names pass.
-            Select Case attribute.Name.ToString.ToLower
+            Select Case attribute.Name.ToLower
                 Case "character"
                     If attribute.Name <> "Character" Then
                         invalidOptionalAttributeFound = True
@@ -1244,7 +1244,7 @@ Public Class Transform
         For Each attribute As XmlAttribute In transform.Attributes
 
             ' Only a miscased "Method" is rejected. Other unknown attribute names pass.
-            Select Case attribute.Name.ToString.ToLower
+            Select Case attribute.Name.ToLower
                 Case "method"
                     If attribute.Name <> validReplaceTransformOptionalAttributes Then
                         invalidOptionalAttributeFound = True
