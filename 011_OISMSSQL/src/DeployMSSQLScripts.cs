@@ -65,8 +65,8 @@ namespace OISMSSQL
             SetSettings();
 
             // Only script 01 is required; the remaining slots up to scriptCount are optional.
-            string zero = startCount.ToString().PadLeft(padValue, '0');
-            designer.AddInput("SQL Script " + zero).WithFileBrowser();
+            string paddedIndex = startCount.ToString().PadLeft(padValue, '0');
+            designer.AddInput("SQL Script " + paddedIndex).WithFileBrowser();
             for (int i = 2; i <= scriptCount; i++)
             {
                 string y = i.ToString().PadLeft(padValue, '0');

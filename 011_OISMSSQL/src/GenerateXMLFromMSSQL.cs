@@ -74,15 +74,15 @@ namespace OISMSSQL
 
             // Only the first query set is required; sets 2..queryCount are added as optional
             // below.
-            string zero = startCount.ToString().PadLeft(padValue, '0');
+            string paddedIndex = startCount.ToString().PadLeft(padValue, '0');
             if (xmlFileOutput == true)
             {
                 // The output-file input exists only when XML File Output is on, and Execute reads
                 // it under the same condition.
-                designer.AddInput(zero + " XML Output File").WithFileBrowser();
+                designer.AddInput(paddedIndex + " XML Output File").WithFileBrowser();
             }
-            designer.AddInput(zero + " SQL Query");
-            designer.AddInput(zero + " SQL Dataset Name");
+            designer.AddInput(paddedIndex + " SQL Query");
+            designer.AddInput(paddedIndex + " SQL Dataset Name");
 
             for (int i = 2; i <= queryCount; i++)
             {
@@ -137,7 +137,7 @@ namespace OISMSSQL
             string fileExtension = ".xml";
             string xmlReturn = "";
 
-            string zero = "";
+            string paddedIndex = "";
             string queryInput = "";
             string dataSetNameInput = "";
 
@@ -147,9 +147,9 @@ namespace OISMSSQL
             // slots they are.
             for (int i = 1; i <= queryCount; i++)
             {
-                zero = i.ToString().PadLeft(padValue, '0');
-                queryInput = request.Inputs[zero + " SQL Query"].AsString();
-                dataSetNameInput = request.Inputs[zero + " SQL Dataset Name"].AsString();
+                paddedIndex = i.ToString().PadLeft(padValue, '0');
+                queryInput = request.Inputs[paddedIndex + " SQL Query"].AsString();
+                dataSetNameInput = request.Inputs[paddedIndex + " SQL Dataset Name"].AsString();
                 if ((queryInput.Length > 0) && (dataSetNameInput.Length > 0))
                 {
                     validQueryCount = validQueryCount + 1;
@@ -159,15 +159,15 @@ namespace OISMSSQL
             // Runs the slots that were counted, in order: filled slots 1, 2 and 4 run 1, 2 and 4.
             for (int j = 1; j <= queryCount; j++)
             {
-                zero = j.ToString().PadLeft(padValue, '0');
-                if ((request.Inputs[zero + " SQL Query"].AsString().Length == 0) || (request.Inputs[zero + " SQL Dataset Name"].AsString().Length == 0))
+                paddedIndex = j.ToString().PadLeft(padValue, '0');
+                if ((request.Inputs[paddedIndex + " SQL Query"].AsString().Length == 0) || (request.Inputs[paddedIndex + " SQL Dataset Name"].AsString().Length == 0))
                 {
                     continue;
                 }
                 string xmlOutputPath;
                 if (xmlFileOutput == true)
                 {
-                    xmlOutputPath = zero + " XML Output File";
+                    xmlOutputPath = paddedIndex + " XML Output File";
                     // The file name is forced to end in ".xml". "out" becomes "out.xml", "out.txt"
                     // becomes "out.xml", and "out.xml" is kept.
                     System.IO.FileInfo x = new System.IO.FileInfo(request.Inputs[xmlOutputPath].AsString());
@@ -200,8 +200,8 @@ namespace OISMSSQL
                     xmlOutputFileNamePath = "false";
                 }
                 
-                sqlQueryText = request.Inputs[zero + " SQL Query"].AsString();
-                dataSetName = request.Inputs[zero + " SQL Dataset Name"].AsString();
+                sqlQueryText = request.Inputs[paddedIndex + " SQL Query"].AsString();
+                dataSetName = request.Inputs[paddedIndex + " SQL Dataset Name"].AsString();
 
                 // Each query gets its own ExecuteSQL, and so its own connection.
                 ExecuteSQL es = new ExecuteSQL();
@@ -209,15 +209,15 @@ namespace OISMSSQL
 
                 // Dictionary.Add throws on a duplicate key; each slot index is used once, so keys
                 // stay unique.
-                output.Add(zero + " SQL Query", sqlQueryText);
-                output.Add(zero + " SQL Dataset Name", dataSetName);
-                output.Add(zero + " XML Output", xmlReturn);
+                output.Add(paddedIndex + " SQL Query", sqlQueryText);
+                output.Add(paddedIndex + " SQL Dataset Name", dataSetName);
+                output.Add(paddedIndex + " XML Output", xmlReturn);
                 
                 if (xmlFileOutput == true)
                 {
-                    output.Add(zero + " XML Output Name", xmlOutputFileName);
-                    output.Add(zero + " XML Output Path", xmlOutputFilePath);
-                    output.Add(zero + " XML Output Name and Path", xmlOutputFileNamePath);
+                    output.Add(paddedIndex + " XML Output Name", xmlOutputFileName);
+                    output.Add(paddedIndex + " XML Output Path", xmlOutputFilePath);
+                    output.Add(paddedIndex + " XML Output Name and Path", xmlOutputFileNamePath);
                 }
             }
 
