@@ -498,7 +498,7 @@ Partial Public Class CreateListItem
         If blnValidProperty = False Then
             Dim strMessage As String = "Invalid input of value ("
             strMessage += _properties(strPropertyField) + ") for property field (" + strPropertyField + "), value must be boolean."
-            log.WriteLog(strMessage, Common.IPLogging.LogLevelEnum.LogError)
+            log.WriteLog(strMessage, Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception(strMessage)
         End If
         log.EndMethod()
@@ -512,7 +512,7 @@ Partial Public Class CreateListItem
         If blnValidProperty = False Then
             Dim strMessage As String = "Invalid input of value ("
             strMessage += _properties(strPropertyField) + ") for property field (" + strPropertyField + "), value must be datetime."
-            log.WriteLog(strMessage, Common.IPLogging.LogLevelEnum.LogError)
+            log.WriteLog(strMessage, Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception(strMessage)
         End If
         log.EndMethod()
@@ -526,7 +526,7 @@ Partial Public Class CreateListItem
         If blnValidProperty = False Then
             Dim strMessage As String = "Invalid input of value ("
             strMessage += _properties(strPropertyField) + ") for property field (" + strPropertyField + "), value must be number."
-            log.WriteLog(strMessage, Common.IPLogging.LogLevelEnum.LogError)
+            log.WriteLog(strMessage, Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception(strMessage)
         End If
         log.EndMethod()

@@ -375,14 +375,14 @@ Public Class GetListItem
             Case "object filters"
             Case "custom caml"
                 If _properties.Item("Custom CAML Query") = String.Empty Then
-                    log.WriteLog("Custom CAML Query must be populated when using 'Custom CAML' Filter Method", IPLogging.LogLevelEnum.LogError)
+                    log.WriteLog("Custom CAML Query must be populated when using 'Custom CAML' Filter Method", IPLogging.LogLevelEnum.Error)
                     Throw New Exception("Custom CAML Query must be populated when using 'Custom CAML' Filter Method.")
                 End If
             Case Else
                 ' Any value not starting with "view:" is rejected; an unknown view name passes
                 ' here and just yields no view in GetView.
                 If InStr(_properties.Item("Filter Method").ToLower(), "view:") <> 1 Then
-                    log.WriteLog("Invalid Filter Method selected.  Filter Method must use Object Filters, Custom CAML or a defined List View", IPLogging.LogLevelEnum.LogError)
+                    log.WriteLog("Invalid Filter Method selected.  Filter Method must use Object Filters, Custom CAML or a defined List View", IPLogging.LogLevelEnum.Error)
                     Throw New Exception("Invalid Filter Method selected.  Filter Method must use Object Filters, Custom CAML or a defined List View.")
                 End If
         End Select
@@ -393,7 +393,7 @@ Public Class GetListItem
         log.StartMethod("ValidateItemsReturnedLimit")
         If _propertyNames.Contains("Items Returned Limit") Then
             If Not IsNumeric(_properties.Item("Items Returned Limit")) Then
-                log.WriteLog("Invalid input for Items Returned Limit.  Input must be numeric (value = " & _properties.Item("Items Returned Limit") & ")", IPLogging.LogLevelEnum.LogError)
+                log.WriteLog("Invalid input for Items Returned Limit.  Input must be numeric (value = " & _properties.Item("Items Returned Limit") & ")", IPLogging.LogLevelEnum.Error)
                 Throw New Exception("Invalid input for Items Returned Limit.  Input must be numeric (value = " & _properties.Item("Items Returned Limit") & ")")
             End If
         End If
@@ -426,7 +426,7 @@ Public Class GetListItem
                 End If
             Next
             If _fieldValid = False Then
-                log.WriteLog("Invalid input for Sort By Field.  Input must match a valid field in the defined list (value = " & _properties.Item("Sort By Field") & ")", IPLogging.LogLevelEnum.LogError)
+                log.WriteLog("Invalid input for Sort By Field.  Input must match a valid field in the defined list (value = " & _properties.Item("Sort By Field") & ")", IPLogging.LogLevelEnum.Error)
                 Throw New Exception("Invalid input for Sort By Field.  Input must match a valid field in the defined list (value = " & _properties.Item("Sort By Field") & ")")
             End If
         End If
@@ -442,7 +442,7 @@ Public Class GetListItem
                 Case "ascending"
                 Case "descending"
                 Case Else
-                    log.WriteLog("Invalid input for Sort Order.  Input must be ""Ascending"" or ""Descending"" (value = " & _properties.Item("Sort Order") & ")", IPLogging.LogLevelEnum.LogError)
+                    log.WriteLog("Invalid input for Sort Order.  Input must be ""Ascending"" or ""Descending"" (value = " & _properties.Item("Sort Order") & ")", IPLogging.LogLevelEnum.Error)
                     Throw New Exception("Invalid input for Sort Order.  Input must be ""Ascending"" or ""Descending"" (value = " & _properties.Item("Sort Order") & ")")
             End Select
         End If

@@ -262,12 +262,12 @@ Public Class MonitorListItem
 
                 MonitorWasFailing = False
             Catch ex As Exception
-                log.WriteLog("Exception trapped monitoring items (Attempt #" & (MonitorFailedCount + 1) & "): " & ex.Message, IPLogging.LogLevelEnum.Exception)
+                log.WriteLog("Exception trapped monitoring items (Attempt #" & (MonitorFailedCount + 1) & "): " & ex.Message, IPLogging.LogLevelEnum.Error)
 
                 ' Only the first failure in a streak raises an event. Later failures are only
                 ' logged, and the total count is reported once monitoring is restored.
                 If MonitorWasFailing = False Then
-                    log.WriteEvent("SharePoint: Error occurred monitoring items.", "Details: " & vbNewLine & ex.Message, IPLogging.LogLevelEnum.Exception)
+                    log.WriteEvent("SharePoint: Error occurred monitoring items.", "Details: " & vbNewLine & ex.Message, IPLogging.LogLevelEnum.Error)
                 End If
 
                 MonitorWasFailing = True
@@ -672,7 +672,7 @@ Public Class MonitorListItem
             Case "custom caml"
                 'Custom CAML must be populated if using built in CAML query
                 If _properties("Custom CAML Query") = String.Empty Then
-                    log.WriteLog("Custom CAML Query must be populated when using 'Custom CAML' Filter Method", IPLogging.LogLevelEnum.Exception)
+                    log.WriteLog("Custom CAML Query must be populated when using 'Custom CAML' Filter Method", IPLogging.LogLevelEnum.Error)
                     Throw New Exception("Custom CAML Query must be populated when using 'Custom CAML' Filter Method.")
                 End If
 
@@ -680,7 +680,7 @@ Public Class MonitorListItem
                 ' Any value starting with "view:" passes here. Whether that view exists is not
                 ' checked, and GetView then returns an empty ID.
                 If InStr(_properties("Filter Method").ToLower, "view:") <> 1 Then
-                    log.WriteLog("Invalid Filter Method selected.  Filter Method must use Object Filters, Custom CAML or a defined List View", IPLogging.LogLevelEnum.Exception)
+                    log.WriteLog("Invalid Filter Method selected.  Filter Method must use Object Filters, Custom CAML or a defined List View", IPLogging.LogLevelEnum.Error)
                     Throw New Exception("Invalid Filter Method selected.  Filter Method must use Object Filters, Custom CAML or a defined List View.")
                 End If
         End Select
@@ -697,7 +697,7 @@ Public Class MonitorListItem
         If _propertyNames.Contains("Items Returned Limit") Then
             ' An empty value fails IsNumeric and throws here.
             If Not IsNumeric(_properties("Items Returned Limit")) Then
-                log.WriteLog("Invalid input for Items Returned Limit.  Input must be numeric (value = " & _properties("Items Returned Limit") & ")", IPLogging.LogLevelEnum.Exception)
+                log.WriteLog("Invalid input for Items Returned Limit.  Input must be numeric (value = " & _properties("Items Returned Limit") & ")", IPLogging.LogLevelEnum.Error)
                 Throw New Exception("Invalid input for Items Returned Limit.  Input must be numeric (value = " & _properties("Items Returned Limit") & ")")
             End If
         End If
@@ -748,7 +748,7 @@ Public Class MonitorListItem
                     'nothing to do here
 
                 Case Else
-                    log.WriteLog("Invalid input for Include New Items.  Input must be ""True"" or ""False"" (value = " & _properties("Include New Items") & ")", IPLogging.LogLevelEnum.Exception)
+                    log.WriteLog("Invalid input for Include New Items.  Input must be ""True"" or ""False"" (value = " & _properties("Include New Items") & ")", IPLogging.LogLevelEnum.Error)
                     Throw New Exception("Invalid input for Include New Items.  Input must be ""True"" or ""False"" (value = " & _properties("Include New Items") & ")")
             End Select
         End If
@@ -780,7 +780,7 @@ Public Class MonitorListItem
 
             ' Object Filters are being used, but neither New or Updated were selected -- throw an exception
             If Not NewOrUpdatedIsSelected Then
-                log.WriteLog("Either ""Include New Items"" or ""Include Updated Items"" must be set to ""True"".", IPLogging.LogLevelEnum.Exception)
+                log.WriteLog("Either ""Include New Items"" or ""Include Updated Items"" must be set to ""True"".", IPLogging.LogLevelEnum.Error)
                 Throw New Exception("Either ""Include New Items"" or ""Include Updated Items"" must be set to ""True"".")
             End If
         End If
@@ -800,7 +800,7 @@ Public Class MonitorListItem
                     'nothing to do here
 
                 Case Else
-                    log.WriteLog("Invalid input for Include Updated Items.  Input must be ""True"" or ""False"" (value = " & _properties("Include Updated Items") & ")", IPLogging.LogLevelEnum.Exception)
+                    log.WriteLog("Invalid input for Include Updated Items.  Input must be ""True"" or ""False"" (value = " & _properties("Include Updated Items") & ")", IPLogging.LogLevelEnum.Error)
                     Throw New Exception("Invalid input for Include Updated Items.  Input must be ""True"" or ""False"" (value = " & _properties("Include Updated Items") & ")")
             End Select
         End If
@@ -824,7 +824,7 @@ Public Class MonitorListItem
             Next
 
             If Not isValid Then
-                log.WriteLog("Invalid input for Sort By Field.  Input must match a valid field in the defined list (value = " & _properties("Sort By Field") & ")", IPLogging.LogLevelEnum.Exception)
+                log.WriteLog("Invalid input for Sort By Field.  Input must match a valid field in the defined list (value = " & _properties("Sort By Field") & ")", IPLogging.LogLevelEnum.Error)
                 Throw New Exception("Invalid input for Sort By Field.  Input must match a valid field in the defined list (value = " & _properties("Sort By Field") & ")")
             End If
         End If
@@ -844,7 +844,7 @@ Public Class MonitorListItem
                     'nothing to do here
 
                 Case Else
-                    log.WriteLog("Invalid input for Sort Order.  Input must be ""Ascending"" or ""Descending"" (value = " & _properties("Sort Order") & ")", IPLogging.LogLevelEnum.Exception)
+                    log.WriteLog("Invalid input for Sort Order.  Input must be ""Ascending"" or ""Descending"" (value = " & _properties("Sort Order") & ")", IPLogging.LogLevelEnum.Error)
                     Throw New Exception("Invalid input for Sort Order.  Input must be ""Ascending"" or ""Descending"" (value = " & _properties("Sort Order") & ")")
             End Select
         End If

@@ -432,7 +432,7 @@ Public Class ObjectCommon
         If Not IsNothing(result) Then
             log.WriteLog("Result = " & result.OuterXml)
         Else
-            log.WriteLog("Result = Unable to identify field based on 'DisplayName' attribute", IPLogging.LogLevelEnum.Debug)
+            log.WriteLog("Result = Unable to identify field based on 'DisplayName' attribute", IPLogging.LogLevelEnum.Information)
         End If
 
         GetFieldByDisplayName = result
@@ -454,7 +454,7 @@ Public Class ObjectCommon
         If Not IsNothing(result) Then
             log.WriteLog("Result = " & result.OuterXml)
         Else
-            log.WriteLog("Result = Unable to identify field based on 'Name' attribute", IPLogging.LogLevelEnum.Debug)
+            log.WriteLog("Result = Unable to identify field based on 'Name' attribute", IPLogging.LogLevelEnum.Information)
         End If
 
         GetFieldByName = result

@@ -144,7 +144,7 @@ Public Class SharepointDomain
             If result.Item(0).FirstChild.InnerText = "0x00000000" Then
                 log.WriteLog("Operation completed successfully")
             Else
-                log.WriteLog("Operation failed to complete successfully. (" & result.Item(0).OuterXml & ")" & vbCrLf & "Batch = " & batch.OuterXml, Common.IPLogging.LogLevelEnum.LogLevelError)
+                log.WriteLog("Operation failed to complete successfully. (" & result.Item(0).OuterXml & ")" & vbCrLf & "Batch = " & batch.OuterXml, Common.IPLogging.LogLevelEnum.Error)
                 Throw New Exception("Exception occurred in SharePointDomain::DeleteListRecord: Operation failed to complete successfully. (" & result.Item(0).OuterXml & ")" & vbCrLf & "Batch = " & batch.OuterXml)
             End If
         End If
@@ -218,7 +218,7 @@ Public Class SharepointDomain
             ' Only SoapException is rewrapped, and other exceptions such as WebException
             ' propagate as thrown. The new exception carries the message and detail text but
             ' not the SoapException itself.
-            log.WriteLog("Exception Trapped: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText, Common.IPLogging.LogLevelEnum.LogLevelError)
+            log.WriteLog("Exception Trapped: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText, Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Exception occurred in SharePointDomain::UpdateListItems: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText)
         End Try
         log.EndMethod()
@@ -255,7 +255,7 @@ Public Class SharepointDomain
                     End If
                 End If
             Else
-                log.WriteLog("Operation failed to complete successfully. (" & result.Item(0).OuterXml & ")" & vbCrLf & "Batch = " & batch.OuterXml, Common.IPLogging.LogLevelEnum.LogLevelError)
+                log.WriteLog("Operation failed to complete successfully. (" & result.Item(0).OuterXml & ")" & vbCrLf & "Batch = " & batch.OuterXml, Common.IPLogging.LogLevelEnum.Error)
                 Throw New Exception("Operation failed to complete successfully. (" & result.Item(0).OuterXml & ")" & vbCrLf & "Batch = " & batch.OuterXml)
             End If
         End If
@@ -285,7 +285,7 @@ Public Class SharepointDomain
             url = Me._list.AddAttachment(list, id, fileName, bin)
             log.WriteLog("Result = " & url)
         Catch e As SoapException
-            log.WriteLog("Exception Trapped: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText & " (Attachment = '" & fileName & "').", Common.IPLogging.LogLevelEnum.LogLevelError)
+            log.WriteLog("Exception Trapped: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText & " (Attachment = '" & fileName & "').", Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Exception occurred in SharePointDomain::AddAttachment: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText & "(Attachment = '" & fileName & "').")
         End Try
         log.EndMethod()
@@ -304,7 +304,7 @@ Public Class SharepointDomain
             result = True
             log.WriteLog("Result = " & result.ToString)
         Catch e As SoapException
-            log.WriteLog("Exception Trapped: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText & " (Attachment = '" & attachmentUrl & "').", Common.IPLogging.LogLevelEnum.LogLevelError)
+            log.WriteLog("Exception Trapped: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText & " (Attachment = '" & attachmentUrl & "').", Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Exception occurred in SharePointDomain::DeleteAttachment: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText & " (Attachment = '" & attachmentUrl & "').")
         End Try
         log.EndMethod()
@@ -317,7 +317,7 @@ Public Class SharepointDomain
             node = Me._list.GetAttachmentCollection(list, id)
             log.WriteLog("Result = " & node.OuterXml)
         Catch e As SoapException
-            log.WriteLog("Exception Trapped: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText, Common.IPLogging.LogLevelEnum.LogLevelError)
+            log.WriteLog("Exception Trapped: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText, Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Exception occurred in SharePointDomain::GetAttachmentCollection: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText)
         End Try
         log.EndMethod()
@@ -353,7 +353,7 @@ Public Class SharepointDomain
             node = Me._list.GetList(list)
             log.WriteLog("Result = " & node.OuterXml)
         Catch e As SoapException
-            log.WriteLog("Exception Trapped: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText, Common.IPLogging.LogLevelEnum.LogLevelError)
+            log.WriteLog("Exception Trapped: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText, Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Exception occurred in SharePointDomain::GetList: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText)
         End Try
         log.EndMethod()
@@ -366,7 +366,7 @@ Public Class SharepointDomain
             node = Me._view.GetViewCollection(list)
             log.WriteLog("Result = " & node.OuterXml)
         Catch e As SoapException
-            log.WriteLog("Exception Trapped: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText, Common.IPLogging.LogLevelEnum.LogLevelError)
+            log.WriteLog("Exception Trapped: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText, Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Exception occurred in SharePointDomain::GetViewCollection: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText)
         End Try
         log.EndMethod()
@@ -382,7 +382,7 @@ Public Class SharepointDomain
             node = Me._list.GetListItems(list, view, query, viewFields, rowLimit.ToString, queryOptions, Nothing)
             log.WriteLog("Result = " & node.OuterXml)
         Catch e As SoapException
-            log.WriteLog("Exception Trapped: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText, Common.IPLogging.LogLevelEnum.LogLevelError)
+            log.WriteLog("Exception Trapped: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText, Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Exception occurred in SharePointDomain::GetListItems: " & e.Message & vbCrLf & "Detail: " & e.Detail.InnerText)
         End Try
         log.EndMethod()
@@ -526,7 +526,7 @@ Public Class SharepointDomain
                 Throw New Exception("Error deleting file: " & encodedUrl & vbCrLf & response)
             End If
         Catch e As Exception
-            log.WriteLog("Exception Trapped: " & e.Message, Common.IPLogging.LogLevelEnum.LogLevelError)
+            log.WriteLog("Exception Trapped: " & e.Message, Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Exception occurred in SharePointDomain::DeleteFile: " _
                 & e.Message & vbCrLf & "Detail: Url = " & url)
         End Try
@@ -556,7 +556,7 @@ Public Class SharepointDomain
             saveTo.Close()
             result = New FileInfo(destination)
         Catch e As Exception
-            log.WriteLog("Exception Trapped: " & e.Message, Common.IPLogging.LogLevelEnum.LogLevelError)
+            log.WriteLog("Exception Trapped: " & e.Message, Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Exception occurred in SharePointDomain::DownloadFile: " & e.Message & vbCrLf _
                 & "Details: Url = " & url & ", Destination = " & destination)
         End Try
@@ -593,7 +593,7 @@ Public Class SharepointDomain
             log.WriteLog("Upload Result = " & Encoding.ASCII.GetString(response))
             result = True
         Catch e As Exception
-            log.WriteLog("Exception Trapped: " & e.Message, Common.IPLogging.LogLevelEnum.LogLevelError)
+            log.WriteLog("Exception Trapped: " & e.Message, Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Exception occurred in SharePointDomain::UploadFile: " & e.Message & vbCrLf _
                 & "Details: Url = " & url & ", File Path = " & filePath)
         End Try

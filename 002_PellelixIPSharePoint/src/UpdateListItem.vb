@@ -251,14 +251,14 @@ Public Class UpdateListItem
         'ID field cannot be blank
         If _properties("ID") = String.Empty Then
             'Throw an exception
-            log.WriteLog("Invalid input for property ""ID"".  Input cannot be blank.", Common.IPLogging.LogLevelEnum.LogError)
+            log.WriteLog("Invalid input for property ""ID"".  Input cannot be blank.", Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Invalid input for property ""ID"".  Input cannot be blank.")
         End If
 
         'ID field must be a number
         If Not IsNumeric(_properties("ID")) Then
             'Throw an exception
-            log.WriteLog("Invalid input for property ""ID"".  Input must be numeric (value = " & _properties("ID") & ")", Common.IPLogging.LogLevelEnum.LogError)
+            log.WriteLog("Invalid input for property ""ID"".  Input must be numeric (value = " & _properties("ID") & ")", Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Invalid input for property ""ID"".  Input must be numeric (value = " & _properties("ID") & ")")
         End If
 
@@ -302,7 +302,7 @@ Public Class UpdateListItem
             Next
             ' Drops the trailing ", "; Count > 0 guarantees at least two characters.
             strBlankFields = Left(strBlankFields, Len(strBlankFields) - 2)
-            log.WriteLog("One or more required fields was populated with a blank value: " & strBlankFields, Common.IPLogging.LogLevelEnum.LogError)
+            log.WriteLog("One or more required fields was populated with a blank value: " & strBlankFields, Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("One or more required fields was populated with a blank value: " & strBlankFields)
         End If
         log.EndMethod()

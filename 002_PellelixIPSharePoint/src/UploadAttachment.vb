@@ -227,7 +227,7 @@ Public Class UploadAttachment
             'Attachment File Name cannot be blank
             If _properties("Attachment File Name") = String.Empty Then
                 'Throw an exception
-                log.WriteLog("Invalid input for property ""Attachment File Name"".  Input cannot be blank.", Common.IPLogging.LogLevelEnum.LogError)
+                log.WriteLog("Invalid input for property ""Attachment File Name"".  Input cannot be blank.", Common.IPLogging.LogLevelEnum.Error)
                 Throw New Exception("Invalid input for property ""Attachment File Name"".  Input cannot be blank.")
             End If
         End If
@@ -244,14 +244,14 @@ Public Class UploadAttachment
         'ID field cannot be blank
         If _properties("ID") = String.Empty Then
             'Throw an exception
-            log.WriteLog("Invalid input for property ""ID"".  Input cannot be blank.", Common.IPLogging.LogLevelEnum.LogError)
+            log.WriteLog("Invalid input for property ""ID"".  Input cannot be blank.", Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Invalid input for property ""ID"".  Input cannot be blank.")
         End If
 
         'ID field must be a number
         If Not IsNumeric(_properties("ID")) Then
             'Throw an exception
-            log.WriteLog("Invalid input for property ""ID"".  Input must be numeric (value = " & _properties("ID") & ")", Common.IPLogging.LogLevelEnum.LogError)
+            log.WriteLog("Invalid input for property ""ID"".  Input must be numeric (value = " & _properties("ID") & ")", Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Invalid input for property ""ID"".  Input must be numeric (value = " & _properties("ID") & ")")
         End If
         log.EndMethod()
@@ -275,7 +275,7 @@ Public Class UploadAttachment
         'SourceFile cannot be blank
         If _properties("Source File Path") = String.Empty Then
             'Throw an exception
-            log.WriteLog("Invalid input for property ""Source File Path"".  Input cannot be blank.", Common.IPLogging.LogLevelEnum.LogError)
+            log.WriteLog("Invalid input for property ""Source File Path"".  Input cannot be blank.", Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Invalid input for property ""Source File Path"".  Input cannot be blank.")
         End If
 
@@ -283,7 +283,7 @@ Public Class UploadAttachment
         _sourceFile = New FileInfo(_properties("Source File Path"))
         If Not _sourceFile.Exists Then
             'Throw an exception
-            log.WriteLog("Invalid input for property ""Source File Path"".  Path does not exist.", Common.IPLogging.LogLevelEnum.LogError)
+            log.WriteLog("Invalid input for property ""Source File Path"".  Path does not exist.", Common.IPLogging.LogLevelEnum.Error)
             Throw New Exception("Invalid input for property ""Source File Path"".  Path does not exist.")
         End If
         log.EndMethod()

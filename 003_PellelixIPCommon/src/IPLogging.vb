@@ -192,9 +192,6 @@ Public Class IPLogging
         Warning
         [Error]
         NoLogging
-        Debug = Information
-        Warnings = Warning
-        Errors = [Error] : ExecutionFailure = [Error] : LogLevelError = [Error] : LogError = [Error] : Exception = [Error]
     End Enum
 
 #End Region

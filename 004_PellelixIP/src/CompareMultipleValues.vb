@@ -229,19 +229,19 @@ Public Class CompareMultipleValues
         If valueCompareOperator = "equals" Then
             compareOperator = Common.AdvancedDataManipulation.CompareOperatorEnum.Equals
         ElseIf valueCompareOperator = "does not equal" Then
-            compareOperator = Common.AdvancedDataManipulation.CompareOperatorEnum.NotEquals
+            compareOperator = Common.AdvancedDataManipulation.CompareOperatorEnum.DoesNotEqual
         ElseIf valueCompareOperator = "less than" Then
             compareOperator = Common.AdvancedDataManipulation.CompareOperatorEnum.LessThan
         ElseIf valueCompareOperator = "less than or equals" Then
-            compareOperator = Common.AdvancedDataManipulation.CompareOperatorEnum.LessOrEqual
+            compareOperator = Common.AdvancedDataManipulation.CompareOperatorEnum.LessThanOrEquals
         ElseIf valueCompareOperator = "greater than" Then
             compareOperator = Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterThan
         ElseIf valueCompareOperator = "greater than or equals" Then
-            compareOperator = Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterOrEqual
+            compareOperator = Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterThanOrEquals
         ElseIf valueCompareOperator = "matches pattern" Then
-            compareOperator = Common.AdvancedDataManipulation.CompareOperatorEnum.Like
+            compareOperator = Common.AdvancedDataManipulation.CompareOperatorEnum.MatchesPattern
         ElseIf valueCompareOperator = "does not match pattern" Then
-            compareOperator = Common.AdvancedDataManipulation.CompareOperatorEnum.NotLike
+            compareOperator = Common.AdvancedDataManipulation.CompareOperatorEnum.DoesNotMatchPattern
         End If
 
         log.WriteLog("Value" & strValueNum & " Compare Operator = " & compareOperator.ToString)
@@ -579,7 +579,7 @@ Public Class CompareMultipleValues
                 ' For Number, only the six ordering and equality operators are accepted. A pattern
                 ' operator is a failure, as an invalid type is.
                 Select Case compareOperator
-                    Case Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.Equals, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterOrEqual, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessOrEqual, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.NotEquals
+                    Case Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.Equals, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterThanOrEquals, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessThanOrEquals, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.DoesNotEqual
                         isValid = True
                     Case Else
                         log.WriteLog("Invalid value provided for Value" & strValueNum & " Compare Operator (value = " & CStr(compareOperator) & ")", IP.Common.IPLogging.LogLevelEnum.Error)
@@ -590,7 +590,7 @@ Public Class CompareMultipleValues
             Case Pellelix.IP.Common.AdvancedDataManipulation.CompareTypeEnum.StringCaseInsensitive, Pellelix.IP.Common.AdvancedDataManipulation.CompareTypeEnum.StringCaseSensitive
                 ' Both string types accept all eight operators, including the pattern ones.
                 Select Case compareOperator
-                    Case Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.Equals, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterOrEqual, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessOrEqual, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.NotEquals, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.Like, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.NotLike
+                    Case Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.Equals, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterThanOrEquals, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.GreaterThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessThanOrEquals, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.LessThan, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.DoesNotEqual, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.MatchesPattern, Pellelix.IP.Common.AdvancedDataManipulation.CompareOperatorEnum.DoesNotMatchPattern
                         isValid = True
                 End Select
             Case Else

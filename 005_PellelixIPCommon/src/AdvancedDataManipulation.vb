@@ -36,7 +36,6 @@ Public Class AdvancedDataManipulation
         GreaterThanOrEquals
         MatchesPattern
         DoesNotMatchPattern
-        NotEquals = DoesNotEqual : LessOrEqual = LessThanOrEquals : GreaterOrEqual = GreaterThanOrEquals : [Like] = MatchesPattern : NotLike = DoesNotMatchPattern
     End Enum
 #End Region
 
